@@ -1,0 +1,16 @@
+Option Strict On
+Option Explicit On
+
+Namespace Mondo
+  Partial Public Class UserWizard1
+
+    '''<summary>
+    '''uscToken control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Mondo.uscLanguageToken
+  End Class
+End Namespace
