@@ -33,7 +33,7 @@ Public Class QRCode
         Dim destRect = New Rectangle(0, 0, width, height)
         Dim destImage = New Bitmap(width, height)
 
-        destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution)
+        If image.HorizontalResolution > 0 Then destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution)
 
         Using gfx As Graphics = Graphics.FromImage(destImage)
             ' SourceCopy overwrites destination pixels instead of blending with them.

@@ -30,7 +30,7 @@ Partial Public Class DKIM
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ScriptsInclude1 As Global.CylaTia.Clients.WebAdmin.Mondo.ScriptsInclude
+    Protected WithEvents ScriptsInclude1 As Global.CylaTia.Clients.WebAdmin.ScriptsInclude
 
     '''<summary>
     '''frmDomainList control.

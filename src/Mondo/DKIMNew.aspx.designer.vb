@@ -12,7 +12,7 @@ Partial Public Class DKIMNew
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Views.uscLanguageToken
+    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Mondo.uscLanguageToken
 
     '''<summary>
     '''UscStyleHeader1 control.
@@ -21,7 +21,7 @@ Partial Public Class DKIMNew
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents UscStyleHeader1 As Global.CylaTia.Clients.WebAdmin.Views.uscStyleHeader
+    Protected WithEvents UscStyleHeader1 As Global.CylaTia.Clients.WebAdmin.Mondo.uscStyleHeader
 
     '''<summary>
     '''ScriptsInclude control.
@@ -30,7 +30,7 @@ Partial Public Class DKIMNew
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ScriptsInclude As Global.CylaTia.Clients.WebAdmin.Views.ScriptsInclude
+    Protected WithEvents ScriptsInclude As Global.CylaTia.Clients.WebAdmin.ScriptsInclude
 
     '''<summary>
     '''frmDKIMSelect control.

@@ -4,7 +4,7 @@ Imports System.IO
 
 Namespace Mondo
 Public Class DKIMNew
-    Inherits CylaTia.Clients.WebAdmin.SecurePage
+    Inherits CylaTia.Clients.WebAdmin.Mondo.SecurePage
 
 
     Public Function GetTranslation(ByVal sToken As String) As String

@@ -30,7 +30,7 @@ Partial Public Class Distributions
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ScriptsInclude1 As Global.CylaTia.Clients.WebAdmin.Mondo.ScriptsInclude
+    Protected WithEvents ScriptsInclude1 As Global.CylaTia.Clients.WebAdmin.ScriptsInclude
 
     '''<summary>
     '''form1 control.

@@ -8,7 +8,7 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents uscToken As Global.uscLanguageToken
+    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Mondo.uscLanguageToken
 
     '''<summary>
     '''UscStyleHeader1 control.
@@ -17,7 +17,7 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents UscStyleHeader1 As Global.uscStyleHeader
+    Protected WithEvents UscStyleHeader1 As Global.CylaTia.Clients.WebAdmin.Mondo.uscStyleHeader
 
     '''<summary>
     '''ScriptsInclude1 control.
@@ -26,7 +26,7 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ScriptsInclude1 As Global.ScriptsInclude
+    Protected WithEvents ScriptsInclude1 As Global.CylaTia.Clients.WebAdmin.ScriptsInclude
 
     '''<summary>
     '''frmUserList control.
@@ -44,7 +44,7 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents btnAdd As Global.uscButton
+    Protected WithEvents btnAdd As Global.CylaTia.Clients.WebAdmin.Mondo.uscButton
 
     '''<summary>
     '''btnSearch control.
@@ -53,7 +53,7 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents btnSearch As Global.uscSearch
+    Protected WithEvents btnSearch As Global.CylaTia.Clients.WebAdmin.Mondo.uscSearch
 
     '''<summary>
     '''litInstructions control.
@@ -80,6 +80,6 @@ Partial Public Class SMS
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents tblDirectories As Global.uscMessageList
+    Protected WithEvents tblDirectories As Global.CylaTia.Clients.WebAdmin.Mondo.uscMessageList
 End Class
 End Namespace

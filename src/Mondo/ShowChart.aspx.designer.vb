@@ -12,7 +12,7 @@ Partial Public Class ShowChart
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.uscLanguageToken
+    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Mondo.uscLanguageToken
 
     '''<summary>
     '''form1 control.

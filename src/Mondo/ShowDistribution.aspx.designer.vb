@@ -12,7 +12,7 @@ Partial Public Class ShowDistribution
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.uscLanguageToken
+    Protected WithEvents uscToken As Global.CylaTia.Clients.WebAdmin.Mondo.uscLanguageToken
 
     '''<summary>
     '''UscStyleHeader1 control.
@@ -21,7 +21,7 @@ Partial Public Class ShowDistribution
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents UscStyleHeader1 As Global.CylaTia.Clients.WebAdmin.uscStyleHeader
+    Protected WithEvents UscStyleHeader1 As Global.CylaTia.Clients.WebAdmin.Mondo.uscStyleHeader
 
     '''<summary>
     '''form1 control.

@@ -185,7 +185,7 @@ Namespace Mondo
 
         moSysOption = New SystemOption
         moSysOption = New SystemOption
-        moSysOption.Scope = SystemOption.Scopes.Postoffice
+        moSysOption.Scope = SystemOption.Options_Scope.Postoffice
         moSysOption.Query = gSession_ACCOUNT
         moSysOption.ValueName = "WebAdmin-DirectoryProvisioningMode"
         moSysOption.GetOption()

@@ -1,0 +1,26 @@
+' Replacement of the server's login store: the Logins table (Postoffice, Username, Password, Rights, Status, Description, TwoFactorKey).
+Namespace CylaTia.Administration
+    Public Class Login
+        Friend Shared Function LoadLogins() As DataTable
+            Return DataStore.LoadTable("Logins", "Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey")
+        End Function
+
+        ''' <summary>The postoffice's logins whose name or description holds sFilter: Username, Status, Rights, Description, DisplayName.</summary>
+        Public Function GetFilteredListDataView(ByVal sPostoffice As String, ByVal sFilter As String, ByVal sSort As String) As DataView
+            Dim oResult As New DataTable("Logins")
+            For Each sColumn As String In New String() {"Username", "Status", "Rights", "Description", "DisplayName"}
+                oResult.Columns.Add(sColumn, GetType(String))
+            Next
+            For Each oRow As DataRow In LoadLogins().Rows
+                If Not String.Equals(oRow("Postoffice"), sPostoffice, StringComparison.OrdinalIgnoreCase) Then Continue For
+                If Not String.IsNullOrEmpty(sFilter) AndAlso CStr(oRow("Username")).IndexOf(sFilter, StringComparison.OrdinalIgnoreCase) < 0 AndAlso CStr(oRow("Description")).IndexOf(sFilter, StringComparison.OrdinalIgnoreCase) < 0 Then Continue For
+                oResult.Rows.Add(oRow("Username"), oRow("Status"), oRow("Rights"), oRow("Description"), oRow("Description"))
+            Next
+            Return New DataView(oResult, "", sSort, DataViewRowState.CurrentRows)
+        End Function
+
+        Public Shared Sub TwoFactor_Clear(ByVal sUsername As String, ByVal sPostoffice As String, ByVal bReset As Boolean)
+            Throw New NotImplementedException("B: two-factor keys")
+        End Sub
+    End Class
+End Namespace
