@@ -19,6 +19,17 @@ Namespace CylaTia.Administration
             Return New DataView(oResult, "", sSort, DataViewRowState.CurrentRows)
         End Function
 
+        ''' <summary>True, with the login's rights, when the postoffice has an enabled login of that name and password.</summary>
+        Public Shared Function Authenticate(ByVal sUsername As String, ByVal sPostoffice As String, ByVal sPassword As String, ByRef sRights As String) As Boolean
+            For Each oRow As DataRow In LoadLogins().Rows
+                If String.Equals(oRow("Postoffice"), sPostoffice, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(oRow("Username"), sUsername, StringComparison.OrdinalIgnoreCase) Then
+                    sRights = CStr(oRow("Rights"))
+                    Return CStr(oRow("Status")) = "1" AndAlso CStr(oRow("Password")) = sPassword
+                End If
+            Next
+            Return False
+        End Function
+
         Public Shared Sub TwoFactor_Clear(ByVal sUsername As String, ByVal sPostoffice As String, ByVal bReset As Boolean)
             Throw New NotImplementedException("B: two-factor keys")
         End Sub
