@@ -2,16 +2,13 @@
 Imports System.Collections.Specialized
 
 Namespace CylaTia.Administration
-    Public Class Settings
+    Partial Public Class Settings
         Public Class Setting
             Public id As String = ""
             Public control As String = ""
             Public ErrorString As String = ""
         End Class
 
-        Public Shared Function GetFilters(ByVal bFlag As Boolean, ByVal sPostoffice As String, ByVal sMailbox As String) As DataTable
-            Throw New NotImplementedException("G: filters")
-        End Function
 
         Public Sub Load()
             Throw New NotImplementedException("H: settings")

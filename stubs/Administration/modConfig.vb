@@ -9,8 +9,9 @@ Namespace CylaTia.Administration
             Return CylaTia.RegistryAccess.ReadValue("SOFTWARE\CylaTia\CylaTia", "Config Directory", "")
         End Function
 
+        ''' <summary>The folder of a service's logs of one kind, under the Logging Directory: for example Logs\SMTP\Activity.</summary>
         Public Function GetLoggingDirectory(ByVal sService As String, ByVal sKind As String) As String
-            Throw New NotImplementedException("I: log folders")
+            Return CylaTia.RegistryAccess.ReadValue("SOFTWARE\CylaTia\CylaTia", "Logging Directory", "") & "\" & sService & "\" & sKind
         End Function
 
         Public Sub SetDefaultAccessAuthorization(ByVal iValue As Integer, ByVal sScheme As String, ByVal sHandler As String)
