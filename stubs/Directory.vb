@@ -1,6 +1,6 @@
 ' Replacement of the server's directory (address book) store.
 Namespace CylaTia
-    Public Class Directory
+    Partial Public Class Directory
         Public Function GetFilteredListDataView(ByVal sPostoffice As String, ByVal sFilter As String) As DataView
             Throw New NotImplementedException("D: directory")
         End Function

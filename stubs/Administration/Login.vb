@@ -1,6 +1,6 @@
 ' Replacement of the server's login store: the Logins table (Postoffice, Username, Password, Rights, Status, Description, TwoFactorKey).
 Namespace CylaTia.Administration
-    Public Class Login
+    Partial Public Class Login
         Friend Shared Function LoadLogins() As DataTable
             Return DataStore.LoadTable("Logins", "Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey")
         End Function

@@ -3,7 +3,7 @@ Imports System.Collections.Specialized
 Imports System.Xml
 
 Namespace CylaTia.Administration
-    Public Class Mailbox
+    Partial Public Class Mailbox
         Public Postoffice As String = ""
         Public MailboxName As String = ""
 
@@ -23,9 +23,6 @@ Namespace CylaTia.Administration
             Throw New NotImplementedException("C: unlock mailbox")
         End Function
 
-        Public Shared Function GetMailboxDLI(ByVal sPostoffice As String, ByVal sId As String) As String
-            Throw New NotImplementedException("D: directory entries")
-        End Function
     End Class
 
     Public Class AddressMap
