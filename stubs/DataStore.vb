@@ -19,7 +19,7 @@ Namespace CylaTia
                     If Not Path.IsPathRooted(sFolder) Then sFolder = Path.Combine(SiteFolder(), sFolder)
                     System.IO.Directory.CreateDirectory(sFolder)
                     sDataFolder = sFolder
-                    If Not File.Exists(TablePath("Registry")) Then Seed()
+                    If Not File.Exists(TablePath("Logins")) Then Seed()
                 End If
                 Return sDataFolder
             End SyncLock
@@ -72,6 +72,9 @@ Namespace CylaTia
             oRegistry.Rows.Add("SOFTWARE\CylaTia\CylaTia", "Enterprise Installed", "1")
             oRegistry.Rows.Add("SOFTWARE\CylaTia\CylaTia\Providers\Authentication", "Two Factor Status", "0")
             oRegistry.Rows.Add("SOFTWARE\CylaTia\CylaTia\Connectors\SMTP", "Domain Keys Status", "0")
+            ' Registry values written into a fresh folder before its first use stand over the seeded ones.
+            oRegistry.PrimaryKey = New DataColumn() {oRegistry.Columns("Key"), oRegistry.Columns("Name")}
+            If File.Exists(TablePath("Registry")) Then oRegistry.Merge(LoadTable("Registry", "Key", "Name", "Value"))
             oRegistry.WriteXml(TablePath("Registry"), XmlWriteMode.WriteSchema)
             For Each sFolder As String In New String() {"Mail", "Config", "Logs"}
                 System.IO.Directory.CreateDirectory(Path.Combine(sDataFolder, sFolder))

@@ -30,8 +30,26 @@ Namespace CylaTia.Administration
             Return False
         End Function
 
+        ''' <summary>The login's two-factor (TOTP) secret, or an empty string when it has none.</summary>
+        Public Shared Function GetTwoFactorKey(ByVal sUsername As String, ByVal sPostoffice As String) As String
+            For Each oRow As DataRow In LoadLogins().Rows
+                If String.Equals(oRow("Postoffice"), sPostoffice, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(oRow("Username"), sUsername, StringComparison.OrdinalIgnoreCase) Then Return If(TryCast(oRow("TwoFactorKey"), String), "")
+            Next
+            Return ""
+        End Function
+
+        ''' <summary>Stores the login's two-factor secret (an empty one clears it).</summary>
+        Public Shared Sub SetTwoFactorKey(ByVal sUsername As String, ByVal sPostoffice As String, ByVal sKey As String)
+            Dim oLogins As DataTable = LoadLogins()
+            For Each oRow As DataRow In oLogins.Rows
+                If String.Equals(oRow("Postoffice"), sPostoffice, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(oRow("Username"), sUsername, StringComparison.OrdinalIgnoreCase) Then oRow("TwoFactorKey") = sKey
+            Next
+            DataStore.SaveTable(oLogins)
+        End Sub
+
+        ''' <summary>Clears the login's two-factor secret, so its next login is offered a new one (with or without bReset).</summary>
         Public Shared Sub TwoFactor_Clear(ByVal sUsername As String, ByVal sPostoffice As String, ByVal bReset As Boolean)
-            Throw New NotImplementedException("B: two-factor keys")
+            SetTwoFactorKey(sUsername, sPostoffice, "")
         End Sub
     End Class
 End Namespace
