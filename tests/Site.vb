@@ -23,6 +23,7 @@ Public Class SiteFixture
         oListener.Stop()
         BaseUrl = "http://127.0.0.1:" & iPort & "/"
         DataFolder = Path.Combine(Path.GetTempPath(), "cylatia-test-" & Guid.NewGuid().ToString("N"))
+        PrepareDataFolder()
         Dim oStart As New ProcessStartInfo("bash", "-c ""exec ./start.sh > '" & DataFolder & ".log' 2>&1""")
         oStart.WorkingDirectory = sRoot
         oStart.UseShellExecute = False
@@ -40,6 +41,10 @@ Public Class SiteFixture
                 If Now > dtGiveUp Or oProcess.HasExited Then Throw New Exception("The site did not start: " & File.ReadAllText(DataFolder & ".log"))
             Loop
         End Using
+    End Sub
+
+    ''' <summary>Runs before the site starts; a fixture of its own may write into DataFolder here (the site seeds the rest on first use).</summary>
+    Protected Overridable Sub PrepareDataFolder()
     End Sub
 
     ''' <summary>A new browser-like client with its own cookie session.</summary>
