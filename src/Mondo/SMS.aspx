@@ -22,6 +22,7 @@
             var oList = MessageLists['tblDirectories'], sField = oEvent.target.textContent;
             var sOrder = oList.extra == '&SortField=' + sField + '&SortOrder=Asc' ? 'Desc' : 'Asc';
             oList.extra = '&SortField=' + sField + '&SortOrder=' + sOrder;
+            oList.page = 1;
             MessageList_Refresh('tblDirectories');
         }
     </script>

@@ -27,8 +27,14 @@ function MessageList_Render(sId, oXml) {
     var oHead = oTable.tHead, oBody = oTable.tBodies[0], oFoot = oTable.tFoot;
     oHead.innerHTML = ''; oBody.innerHTML = ''; oFoot.innerHTML = '';
     if (!oXml || !oXml.documentElement) return;
-    var aElements = oXml.getElementsByTagName('ELEMENT');
-    for (var i = 0; i < aElements.length; i++) {
+    var oBase = oXml.documentElement, aElements = oXml.getElementsByTagName('ELEMENT'), iPage = parseInt(oBase.getAttribute('PAGE')) || 1;
+    // Request writes the pages around the asked one too (from TOP_INDEX): show the asked page's items only.
+    var iFirst = 0, iEnd = aElements.length;
+    if (oBase.hasAttribute('ITEMS_CURRENT_PAGE')) {
+        iFirst = Math.max(0, (iPage - 1) * (parseInt(oBase.getAttribute('IPP')) || 10) - (parseInt(oBase.getAttribute('TOP_INDEX')) || 0));
+        iEnd = Math.min(iEnd, iFirst + (parseInt(oBase.getAttribute('ITEMS_CURRENT_PAGE')) || 0));
+    }
+    for (var i = iFirst; i < iEnd; i++) {
         var oElement = aElements[i], oRow = oBody.insertRow(-1), oActions = null;
         oRow.setAttribute('data-id', oElement.getAttribute('ID'));
         for (var oChild = oElement.firstElementChild; oChild; oChild = oChild.nextElementSibling) {
@@ -42,12 +48,11 @@ function MessageList_Render(sId, oXml) {
                 oActions.appendChild(oLink);
                 oActions.appendChild(document.createTextNode(' '));
             } else {
-                if (i == 0) { var oHeading = document.createElement('th'); oHeading.textContent = oChild.tagName; oHead.appendChild(oHeading); }
+                if (i == iFirst) { var oHeading = document.createElement('th'); oHeading.textContent = oChild.tagName; oHead.appendChild(oHeading); }
                 oRow.insertCell(-1).textContent = oChild.textContent;
             }
         }
     }
-    var oBase = oXml.documentElement, iPage = parseInt(oBase.getAttribute('PAGE')) || 1;
     var iPages = Math.ceil((parseInt(oBase.getAttribute('TOTAL_ITEMS')) || 0) / (parseInt(oBase.getAttribute('IPP')) || 10));
     var oCell = oFoot.insertRow(-1).insertCell(-1);
     oCell.textContent = (parseInt(oBase.getAttribute('TOTAL_ITEMS')) || 0) + ' ';
