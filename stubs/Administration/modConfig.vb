@@ -14,24 +14,33 @@ Namespace CylaTia.Administration
             Return CylaTia.RegistryAccess.ReadValue("SOFTWARE\CylaTia\CylaTia", "Logging Directory", "") & "\" & sService & "\" & sKind
         End Function
 
+        ''' <summary>The default access of the RELAY and SMTP IP lists: 1 allows, 0 denies the addresses not listed.
+        ''' A value other than 0 or 1 is not stored.</summary>
         Public Sub SetDefaultAccessAuthorization(ByVal iValue As Integer, ByVal sScheme As String, ByVal sHandler As String)
-            Throw New NotImplementedException("H: access lists")
+            Settings.SetValue(If(sScheme = "RELAY", "smtpRelayAccess", "smtpIPAccess"), CStr(iValue))
         End Sub
 
         Public Function GetDefaultAccessAuthorization(ByVal sScheme As String, ByVal sHandler As String) As Integer
-            Throw New NotImplementedException("H: access lists")
+            Return CInt(Settings.GetValue(If(sScheme = "RELAY", "smtpRelayAccess", "smtpIPAccess")))
         End Function
 
         Public Sub SetPOPDefaultAccessAuthorization(ByVal iValue As Integer, ByVal sHandler As String)
-            Throw New NotImplementedException("H: access lists")
+            Settings.SetValue("popIPAccess", CStr(iValue))
         End Sub
 
         Public Function GetPOPDefaultAccessAuthorization(ByVal sHandler As String) As Integer
-            Throw New NotImplementedException("H: access lists")
+            Return CInt(Settings.GetValue("popIPAccess"))
         End Function
 
+        Private ReadOnly asRightLists() As String = {"", "RELAY", "SMTP", "POP"}
+
+        ''' <summary>The right (access list) of a scheme: RELAY 1, SMTP 2, POP 3; 0 for none.</summary>
         Public Function GetRight(ByVal sScheme As String) As Integer
-            Throw New NotImplementedException("H: access lists")
+            Return Math.Max(0, Array.IndexOf(asRightLists, UCase(sScheme)))
+        End Function
+
+        Friend Function RightList(ByVal iRight As Integer) As String
+            Return asRightLists(iRight)
         End Function
     End Module
 
