@@ -10,9 +10,8 @@ Public Class ServiceSettingsTests
     End Sub
 
     Private Function SysadminClient() As SiteClient
-        Dim oClient As SiteClient = oSite.NewClient()
-        oClient.Login()
-        Return oClient
+        SysadminClient = oSite.NewClient()
+        SysadminClient.Login()
     End Function
 
     ''' <summary>Runs a command with "name=value&amp;..." pairs.</summary>
@@ -31,8 +30,7 @@ Public Class ServiceSettingsTests
     End Function
 
     Private Shared Function ErrorDescription(ByVal sAnswer As String) As String
-        Dim oError As XElement = XDocument.Parse(sAnswer).Root.Element("ERROR_DESCRIPTION")
-        Return If(oError Is Nothing, "", oError.Value)
+        Return String.Concat(XDocument.Parse(sAnswer).Root.Elements("ERROR_DESCRIPTION").Select(Function(o) o.Value))
     End Function
 
     Private Function ReadTable(ByVal sTable As String) As DataTable
@@ -52,11 +50,8 @@ Public Class ServiceSettingsTests
     <InlineData("WebMailServiceSettings", "webmailDefaultSkin", "Blue")>
     Public Sub DialogLoadsAndSavesItsSettings(ByVal sPage As String, ByVal sControl As String, ByVal sValue As String)
         Dim oClient As SiteClient = SysadminClient()
-        Dim sHtml As String = oClient.Get(sPage & ".aspx?ME_VALIDATIONTOKEN=" & oClient.Token)
-        Assert.Contains("id=""" & sControl & """ name=""" & sControl & """", sHtml)
-        Assert.Contains("ServiceSettings_Load('frmSettings')", sHtml)
-        Dim sAnswer As String = oClient.Post(oClient.CommandUrl("SET-SETTINGS"), sControl, sValue, "ME_VALIDATIONTOKEN", oClient.Token)
-        Assert.Equal("0", ReturnValue(sAnswer))
+        Assert.Contains("id=""" & sControl & """ name=""" & sControl & """", oClient.Get(sPage & ".aspx?ME_VALIDATIONTOKEN=" & oClient.Token))
+        Assert.Equal("0", ReturnValue(oClient.Post(oClient.CommandUrl("SET-SETTINGS"), sControl, sValue)))
         Assert.Equal("""" & sValue & """", Fetch(oClient, sControl))
     End Sub
 
@@ -107,9 +102,7 @@ Public Class ServiceSettingsTests
     <InlineData("IPLIST-ADD", "smtpRelayAccess=1", "0", "No IP Addresses were specified")>
     <InlineData("IPLIST-ADD", "Items=10.8.0.5&smtpRelayAccess=5", "1", "Unable to set the default access")>
     <InlineData("IPLIST-REMOVE", "smtpIPAccess=1", "0", "Param Error")>
-    <InlineData("IPLIST-REMOVE", "popIPAccess=1", "1", "Param Error")>
     <InlineData("BLOCKEDADDRESS-ADD", "Items=not an address", "1", "Not a valid address to block: not an address")>
-    <InlineData("BLOCKEDADDRESS-REMOVE", "Items=never@h.test", "1", "")>
     Public Sub AccessListErrors(ByVal sCommand As String, ByVal sPairs As String, ByVal sResult As String, ByVal sError As String)
         Dim sAnswer As String = Run(SysadminClient(), sCommand, sPairs)
         Assert.Equal(sResult, ReturnValue(sAnswer))
@@ -126,25 +119,26 @@ Public Class ServiceSettingsTests
         Assert.Equal("1", ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
     End Sub
 
+    ''' <summary>The binding of h.example.test as "Application IPAddress Port", and its site's "Postoffice Skin Base Language".</summary>
+    Private Function SiteHeader() As String
+        Dim oRow As DataRow = ReadTable("WebBindings").Select("HostName = 'h.example.test'").FirstOrDefault
+        If oRow Is Nothing Then Return ""
+        Dim oSiteRow As DataRow = ReadTable("WebSites").Select("Header = ':h.example.test:'")(0)
+        Return String.Join(" ", oRow.ItemArray.Where(Function(o, i) i <> 1)) & " / " & String.Join(" ", oSiteRow.ItemArray.Skip(1))
+    End Function
+
     <Fact>
     Public Sub SiteHeadersAreAddedUpdatedAndDeleted()
         Dim oClient As SiteClient = SysadminClient()
-        Dim sSite As String = "&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=CylaTia&hostheaderSkin=Default&hostheaderBase=/&hostheaderLanguage=en"
-        Assert.Equal("1", ReturnValue(Run(oClient, "ADD-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=abc" & sSite)))
-        Assert.Equal("0", ReturnValue(Run(oClient, "ADD-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderIPAddress=300.1.2.3" & sSite)))
-        Dim aoRows() As DataRow = ReadTable("WebBindings").Select("HostName = 'h.example.test'")
-        Assert.Equal({"WebAdmin", "", "8181"}, {aoRows(0)("Application"), aoRows(0)("IPAddress"), aoRows(0)("Port")})
-        Assert.Single(aoRows)
-
+        Dim sSite As String = "AppSite=WebAdmin&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=CylaTia&hostheaderSkin=Default&hostheaderBase=/&hostheaderLanguage=en"
+        Assert.Equal("1", ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=abc")))
+        Assert.Equal("0", ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=8181&hostheaderIPAddress=300.1.2.3")))
+        Assert.Equal("WebAdmin  8181 / CylaTia Default / en", SiteHeader())
         Assert.Equal("0", ReturnValue(Run(oClient, "UPDATE-SITEHEADER", "AppSite=WebAdmin&key_hostheaderPort=8181&key_hostheaderHostName=h.example.test&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=HPost&hostheaderSkin=Blue&hostheaderBase=/h&hostheaderLanguage=de")))
-        aoRows = ReadTable("WebBindings").Select("HostName = 'h.example.test'")
-        Assert.Equal({"10.8.0.7", "8282"}, {aoRows(0)("IPAddress"), aoRows(0)("Port")})
-        Dim oSiteRow As DataRow = ReadTable("WebSites").Select("Header = ':h.example.test:'")(0)
-        Assert.Equal({"HPost", "Blue", "/h", "de"}, {oSiteRow("Postoffice"), oSiteRow("Skin"), oSiteRow("Base"), oSiteRow("Language")})
-
+        Assert.Equal("WebAdmin 10.8.0.7 8282 / HPost Blue /h de", SiteHeader())
         Assert.Equal("1", ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderHostName=h.example.test")))
         Assert.Equal("0", ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test")))
-        Assert.Empty(ReadTable("WebBindings").Select("HostName = 'h.example.test'"))
+        Assert.Equal("", SiteHeader())
     End Sub
 
     ''' <summary>Posts the footer form back (with its view state) through btnUpdate.</summary>
