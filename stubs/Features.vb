@@ -108,9 +108,12 @@ Namespace CylaTia
             Return OptionIsOn(CStr(oSession("AUTH_ACCOUNT")), "Feature-" & sFeature)
         End Function
 
-        ''' <summary>1 when the service runs.</summary>
+        ''' <summary>1 when the service's kept state (the Services table) is running.</summary>
         Public Function GetServiceStatus(ByVal sServiceName As String, ByVal sMachineName As String) As Integer
-            Throw New NotImplementedException("I: service status")
+            For Each oRow As DataRow In DataStore.LoadTable("Services", "ShortName", "Status").Rows
+                If String.Equals(oRow("ShortName"), sServiceName, StringComparison.OrdinalIgnoreCase) AndAlso oRow("Status") = "Running" Then Return 1
+            Next
+            Return 0
         End Function
     End Class
 End Namespace
