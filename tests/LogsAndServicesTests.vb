@@ -1,11 +1,7 @@
 Imports System.IO.Compression
 Imports Newtonsoft.Json.Linq
 
-''' <summary>
-''' Family I: log downloads, system monitors and metrics, diagnostic reports, service actions and message
-''' tracking. The SMTP activity log of a day is Logs/SMTP/Activity/yyMMdd.log in W3C form with the fields
-''' time c-ip s-postoffice x-message-id cs-method cs-data.
-''' </summary>
+''' <summary>Family I: logs, monitors, diagnostics, services, message tracking over Logs/SMTP/Activity/yyMMdd.log.</summary>
 <Collection("Site")>
 Public Class LogsAndServicesTests
     Private ReadOnly oSite As SiteFixture
@@ -162,7 +158,7 @@ Public Class LogsAndServicesTests
     <InlineData("FamI-3", "0", "Unable to trace message. Message does not seem to have been routed through CylaTia queues.")>
     Public Sub TraceMessageFollowsTheQueues(ByVal sMessageId As String, ByVal sBacktrace As String, ByVal sTrace As String)
         Dim sAnswer As String = Sysadmin().Command("TRACE-MESSAGE", "Date", "990101", "MessageID", sMessageId, "Backtrace", sBacktrace)
-        Dim asLines() As String = sAnswer.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
-        If sAnswer.StartsWith("Unable") Then Assert.Equal(sTrace, sAnswer) Else Assert.Equal(sTrace, String.Join(",", asLines.Select(Function(s) String.Join(" ", s.Split(" "c).Skip(3).Take(2)))))
+        If Not sAnswer.StartsWith("Unable") Then sAnswer = String.Join(",", sAnswer.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) String.Join(" ", s.Split(" "c).Skip(3).Take(2))))
+        Assert.Equal(sTrace, sAnswer)
     End Sub
 End Class
