@@ -94,6 +94,7 @@ Namespace CylaTia.Administration
             If oFilter Is Nothing Then Return 0
             Dim sScriptFile As String = GetScriptPath(oFilter("CriteriaId"), sPostoffice, False)
             If File.Exists(sScriptFile) Then File.Delete(sScriptFile)
+            ' The first column of each item table is the filter column that names its list (ActionId, CriteriaId).
             For Each oItems As DataTable In New DataTable() {Task.LoadTasks(), Criteria.LoadRules()}
                 Dim sListColumn As String = oItems.Columns(0).ColumnName
                 For Each oRow As DataRow In oItems.Select().Where(Function(r) r(sListColumn) = oFilter(sListColumn))
