@@ -12,7 +12,7 @@
         <asp:Literal ID="litError" runat="server" />
         <table>
             <tr><td class="ME_FieldLabel"><%= GetTranslation("[ME_TXT-SelectorName]") %></td><td><asp:TextBox ID="txtSelectorName" runat="server" /></td></tr>
-            <tr><td class="ME_FieldLabel"><%= GetTranslation("[ME_TXT-KeySize]") %></td><td><asp:DropDownList ID="lstKeySize" runat="server" /></td></tr>
+            <tr><td class="ME_FieldLabel"><%= GetTranslation("[ME_TXT-KeySize]") %></td><td><asp:DropDownList ID="lstKeySize" runat="server"><asp:ListItem Value="" Text="" /></asp:DropDownList></td></tr>
         </table>
         <asp:Button ID="btnAction" runat="server" OnClick="CreateSelector" />
         <asp:Button ID="btnCancel" runat="server" OnClientClick="self.close(); return false;" />
