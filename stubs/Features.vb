@@ -37,9 +37,9 @@ Namespace CylaTia
             Return UCase(CStr(oSession("AUTH_RIGHTS"))) = "SYSADMIN"
         End Function
 
-        ''' <summary>SYSADMIN reaches every postoffice; anyone else only the postoffice of the session (or none named).</summary>
+        ''' <summary>SYSADMIN reaches every postoffice (and all of them, named by none); anyone else only the postoffice of the session.</summary>
         Public Shared Function HasAccessToPostoffice(ByVal oSession As HttpSessionState, ByVal sPostoffice As String) As Boolean
-            If UserIsSYSADMIN(oSession) OrElse String.IsNullOrEmpty(sPostoffice) Then Return True
+            If UserIsSYSADMIN(oSession) Then Return True
             Return String.Equals(sPostoffice, CStr(oSession("AUTH_ACCOUNT")), StringComparison.OrdinalIgnoreCase)
         End Function
 

@@ -80,6 +80,7 @@ Public Class LogsAndServicesTests
         Dim oAdmin As SiteClient = PostofficeAdmin()
         Assert.Equal(sHeader & sFamILines, oAdmin.Command("GET-LOG-FILE", "Service", "SMTP", "File", "990101.log", "PostOffice", "FamI").Replace(vbCrLf, vbLf))
         Assert.Equal("", oAdmin.Command("GET-LOG-FILE", "Service", "SMTP", "File", "990101.log", "PostOffice", "FamIOther"))
+        Assert.Equal("", oAdmin.Command("GET-LOG-FILE", "Service", "SMTP", "File", "990101.log"))
         Assert.Equal("Access denied. You need to be logged in as a sysadmin to monitor system performance", oAdmin.Command("GET-SYSTEM-METRICS"))
         Assert.DoesNotContain("ProcessorCount", oAdmin.Command("GET-SYSTEM-MONITORS", "Format", "JSON"))
         Assert.DoesNotContain("Diagnostic report", oAdmin.Command("GET-DIAGNOSTIC"))
