@@ -50,7 +50,7 @@ Partial Public Class Distributions
 
             Try
                 For Each sName As String In FileIO.FileSystem.GetFiles(g_campaignDir)
-                    ddlCampaigns.Items.Add(sName.Substring(sName.LastIndexOf("\") + 1, sName.LastIndexOf(".") - sName.LastIndexOf("\") - 1))
+                    ddlCampaigns.Items.Add(IO.Path.GetFileNameWithoutExtension(sName))
                 Next
             Catch ex As Exception
             End Try
