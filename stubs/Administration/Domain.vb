@@ -1,6 +1,6 @@
 ' Replacement of the server's domains: the Domains table (DomainID, AccountName, DomainName, Status, RedirectionStatus, RedirectionHosts).
 Namespace CylaTia.Administration
-    Public Class Domain
+    Partial Public Class Domain
         Public DomainID As String = ""
         Public AccountName As String = ""
         Public DomainName As String = ""
