@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="me" TagName="Button" Src="~/Mondo/uscButton.ascx" %>
 <%@ Register TagPrefix="me" TagName="Search" Src="~/Mondo/uscSearch.ascx" %>
 <%@ Register TagPrefix="me" TagName="MessageList" Src="~/Mondo/uscMessageList.ascx" %>
-<asp:Content ContentPlaceHolderID="ListTitle" runat="server"><%= uscToken.GetText("[ME_TXT-Mailboxes]") %></asp:Content>
+<asp:Content ContentPlaceHolderID="ListTitle" runat="server"><%= uscToken.GetText("[ME_TXT-MailboxList]") %></asp:Content>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
     <me:LanguageToken ID="uscToken" runat="server" />
     <p><asp:Literal ID="litInstructions" runat="server" /></p>

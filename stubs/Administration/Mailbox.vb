@@ -128,7 +128,7 @@ Namespace CylaTia.Administration
             Dim sLogs As String = RegistryAccess.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Logging Directory", "", "")
             If Not System.IO.Directory.Exists(sLogs) Then Return
             For Each sService As String In System.IO.Directory.GetDirectories(sLogs).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s)
-                Dim sPath As String = modConfig.GetLoggingDirectory(sService, "Activity") & "\" & sFile
+                Dim sPath As String = (modConfig.GetLoggingDirectory(sService, "Activity") & "\" & sFile).Replace("\", "/")
                 If Not File.Exists(sPath) Then Continue For
                 Dim asFields() As String = {}
                 For Each sLine As String In File.ReadAllLines(sPath)
