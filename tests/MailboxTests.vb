@@ -1,0 +1,165 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>Family C: postoffices, the mailbox list page, the new-mailbox wizard and the mailbox commands.</summary>
+<Collection("Site")>
+Public Class MailboxTests
+    Private ReadOnly oSite As SiteFixture
+    Private Const OK As String = "<RETURN_VALUE>0</RETURN_VALUE>"
+
+    Public Sub New(ByVal oSite As SiteFixture)
+        Me.oSite = oSite
+    End Sub
+
+    Private Function Sysadmin() As SiteClient
+        Dim oClient As SiteClient = oSite.NewClient()
+        oClient.Login()
+        Return oClient
+    End Function
+
+    ''' <summary>Makes the postoffice (domain: name.test) if new; logs in as its ADMIN.</summary>
+    Private Function AdminOf(ByVal sPostoffice As String) As SiteClient
+        Sysadmin().Command("ADD-POSTOFFICE", "PostofficeName", sPostoffice, "DomainName", sPostoffice.ToLower() & ".test", "AdminPassword", "pw")
+        Dim oClient As SiteClient = oSite.NewClient()
+        Assert.Contains("""AuthenticationResult"":1", oClient.Login("ADMIN@" & sPostoffice, "pw"))
+        Return oClient
+    End Function
+
+    Private Shared Sub SetOption(ByVal oClient As SiteClient, ByVal sName As String, ByVal sValue As String)
+        Assert.Contains(OK, oClient.Command("SET-PO-OPTION", "Option", "WebAdmin-" & sName, "Value", sValue))
+    End Sub
+
+    ''' <summary>Posts ADD-MBX as the wizard's form does.</summary>
+    Private Shared Function AddMailbox(ByVal oClient As SiteClient, ByVal sPostoffice As String, ByVal sMailbox As String, ByVal ParamArray asFields() As String) As String
+        If Not asFields.Contains("Rights") Then asFields = asFields.Concat({"Rights", "USER"}).ToArray()
+        Return oClient.Post("Mondo/Request.aspx?Cmd=ADD-MBX", {"ME_VALIDATIONTOKEN", oClient.Token, "Postoffice", sPostoffice, "Mailbox", sMailbox, "Password", "pw"}.Concat(asFields).ToArray())
+    End Function
+
+    Private Shared Function Page(ByVal oClient As SiteClient, ByVal sPage As String) As String
+        Return oClient.Get("Mondo/" & sPage & "?ME_VALIDATIONTOKEN=" & oClient.Token)
+    End Function
+
+    Private Shared Function Ids(ByVal sList As String) As String
+        Return String.Join(",", Regex.Matches(sList, "<ELEMENT ID=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
+    End Function
+
+    <Fact>
+    Public Sub PostofficesAreAddedListedAndRemovedBySysadminOnly()
+        Dim oSys As SiteClient = Sysadmin()
+        Assert.Contains(OK, oSys.Command("ADD-POSTOFFICE", "PostofficeName", "FamC-Po", "DomainName", "famc-po.test", "AdminPassword", "pw"))
+        Assert.Contains("Unable to create Postoffice", oSys.Command("ADD-POSTOFFICE", "PostofficeName", "FamC-Po", "DomainName", "other.test", "AdminPassword", "pw"))
+        Assert.Contains("<Name>FamC-Po</Name>", oSys.Command("LIST-POSTOFFICES"))
+        Assert.Contains("""Name"":""FamC-Po"",""Account"":""FamC-Po"",""Status"":1", oSys.Command("LIST-POSTOFFICES", "Format", "JSON"))
+        Dim oAdmin As SiteClient = AdminOf("FamC-Po")
+        Assert.Equal("", oAdmin.Command("LIST-POSTOFFICES"))
+
+        Assert.Contains(OK, oSys.Command("DELETE-POSTOFFICE", "Postoffice", "FamC-Po"))
+        Assert.DoesNotContain("FamC-Po", oSys.Command("LIST-POSTOFFICES"))
+        Assert.Contains("""AuthenticationResult"":3", oSite.NewClient().Login("ADMIN@FamC-Po", "pw"))
+    End Sub
+
+    <Fact>
+    Public Sub WizardAddsMailboxWithMapsRedirectionAndDirectoryEntryAndDeleteRemovesIt()
+        Dim oAdmin As SiteClient = AdminOf("FamC-Add")
+        Dim sWizard As String = Page(oAdmin, "UserWizard1.aspx")
+        Assert.Contains("aDomains = [""famc-add.test""]", sWizard)
+        Assert.Contains("""Postoffice"":""FamC-Add""", sWizard)
+
+        Assert.Contains(OK, AddMailbox(oAdmin, "FamC-Add", "alice", "DisplayName", "Alice Add", "RedirectStatus", "on", "RedirectAddress", "a@b.test", "AddToDirectory", "on",
+                                                                     "AddressMap", "alice@famc-add.test", "AddressMap_Status", "on", "AddressMap", "al@famc-add.test", "AddressMap_Status", "off"))
+        Assert.Contains("ELEMENT ID=""alice""", oAdmin.Command("LIST-MAILBOXES"))
+        Dim sMaps As String = oAdmin.Command("LIST-ADDRESS-MAPS", "Mailbox", "alice", "Format", "JSON")
+        Assert.Contains("""SourceAddress"":""alice@famc-add.test"",""TargetAddress"":""alice@FamC-Add"",""Status"":1", sMaps)
+        Assert.DoesNotContain("al@", sMaps)
+        Assert.Contains("<RedirectAddress>a@b.test</RedirectAddress>", oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", "alice"))
+        Assert.Contains("<DisplayName>Alice Add</DisplayName>", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))
+
+        oAdmin.Command("DELETE-MBX", "Mailbox", "alice")
+        Assert.Equal("ADMIN", Ids(oAdmin.Command("LIST-MAILBOXES")))
+        Assert.DoesNotContain("alice", oAdmin.Command("LIST-ADDRESS-MAPS", "Mailbox", "alice"))
+        Assert.DoesNotContain("Alice Add", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))
+    End Sub
+
+    <Theory>
+    <InlineData("ADMIN", "pw", "A mailbox of that name already exists.")>
+    <InlineData("", "pw", "You must enter a valid mailbox name.")>
+    <InlineData("a b", "pw", "holds characters that a name may not hold")>
+    <InlineData("bob", "", "The password does not meet the server policy.")>
+    Public Sub AddMailboxAnswersTheErrorText(ByVal sMailbox As String, ByVal sPassword As String, ByVal sError As String)
+        Dim oAdmin As SiteClient = AdminOf("FamC-Err")
+        Assert.Contains(sError, oAdmin.Post("Mondo/Request.aspx?Cmd=ADD-MBX", "ME_VALIDATIONTOKEN", oAdmin.Token, "Mailbox", sMailbox, "Password", sPassword, "Rights", "USER"))
+    End Sub
+
+    <Theory>
+    <InlineData("1", "25", "<QuotaStatus>1</QuotaStatus>" & vbNewLine & "<QuotaSize>40</QuotaSize>")>
+    <InlineData("0", "25", "<QuotaStatus>1</QuotaStatus>" & vbNewLine & "<QuotaSize>25</QuotaSize>")>
+    <InlineData("0", "-1", "<QuotaStatus>0</QuotaStatus>")>
+    Public Sub QuotaFollowsThePostofficeOptions(ByVal sCanEditSize As String, ByVal sDefaultSize As String, ByVal sOptions As String)
+        Dim oAdmin As SiteClient = AdminOf("FamC-Quota")
+        SetOption(oAdmin, "CanEditMailboxSize", sCanEditSize)
+        SetOption(oAdmin, "DefaultMailboxSize", sDefaultSize)
+        Dim sMailbox As String = "q" & sCanEditSize & sDefaultSize
+        Assert.Contains(OK, AddMailbox(oAdmin, "FamC-Quota", sMailbox, "QuotaStatus", "1", "QuotaSize", "40"))
+        Assert.Contains(sOptions, oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", sMailbox))
+    End Sub
+
+    <Fact>
+    Public Sub ListMailboxesFiltersSortsPagesAndOffersActionsByRights()
+        Dim oAdmin As SiteClient = AdminOf("FamC-List")
+        AddMailbox(Sysadmin(), "FamC-List", "root", "Rights", "SYSADMIN")
+        For Each sMailbox As String In {"k1", "k2", "k3"}
+            AddMailbox(oAdmin, "FamC-List", sMailbox)
+        Next
+        SetOption(oAdmin, "CanEditMailboxes", "1")
+        Assert.Equal("k3,k2,k1", Ids(oAdmin.Command("LIST-MAILBOXES", "Filter", "k", "SortOrder", "Desc")))
+        Assert.Contains("PAGE=""2"" TOP_INDEX=""0"" ITEMS_CURRENT_PAGE=""2"" IPP=""2"" TOTAL_ITEMS=""5""", oAdmin.Command("LIST-MAILBOXES", "IPP", "2", "Page", "2"))
+        ' A SYSADMIN row may only be viewed; the rest refer to the refused licence.
+        Dim sRoot As String = oAdmin.Command("LIST-MAILBOXES", "Filter", "root")
+        Assert.Equal(1, Regex.Matches(sRoot, "<ACTION TYPE=""VIEW"">").Count)
+        Assert.DoesNotContain("ALERT", sRoot)
+        Assert.Equal(2, Regex.Matches(oAdmin.Command("LIST-MAILBOXES", "Filter", "k1"), "<ACTION TYPE=""ALERT"">").Count)
+        SetOption(oAdmin, "CanEditMailboxes", "0")
+        Dim sAll As String = oAdmin.Command("LIST-MAILBOXES")
+        Assert.Equal(5, Regex.Matches(sAll, "<ACTION TYPE=""VIEW"">").Count)
+        Assert.DoesNotContain("ALERT", sAll)
+    End Sub
+
+    <Fact>
+    Public Sub UserListShowsTheMaximumAndTheAddButtonByRights()
+        Dim oAdmin As SiteClient = AdminOf("FamC-Page")
+        SetOption(oAdmin, "CanEditMailboxes", "1")
+        SetOption(oAdmin, "MaxMailboxes", "5")
+        Dim sPage As String = Page(oAdmin, "UserList.aspx")
+        Assert.Contains("You are able to configure a maximum of 5 mailboxes.", sPage)
+        Assert.Contains("onclick=""alert(&#39;You are not licensed to use this feature!&#39;);""", sPage)
+        Assert.Contains("Cmd=DELETE-MBX", sPage)
+        SetOption(oAdmin, "CanEditMailboxes", "0")
+        Assert.Matches("<input type=""button"" id=""[^""]*btnAdd""[^>]*disabled=""disabled""", Page(oAdmin, "UserList.aspx"))
+        Assert.DoesNotContain("maximum of", Page(Sysadmin(), "UserList.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub MailboxOptionsAreSetByXmlAndFormAndUnlocked()
+        Dim oAdmin As SiteClient = AdminOf("FamC-Opt")
+        AddMailbox(oAdmin, "FamC-Opt", "opt")
+        Dim oXml As New StringContent("<MAILBOX><Locked>1</Locked><QuotaSize>77</QuotaSize></MAILBOX>", Text.Encoding.UTF8, "text/xml")
+        Assert.Contains(">0<", oAdmin.Http.PostAsync(oAdmin.CommandUrl("SET-MBX-OPTIONS", "Mailbox", "opt"), oXml).Result.Content.ReadAsStringAsync().Result)
+        Assert.Contains(OK, oAdmin.Post("Mondo/Request.aspx?Cmd=SET-MBX-OPTIONS&Mailbox=opt", "ME_VALIDATIONTOKEN", oAdmin.Token, "RedirectAddress", "r@x.test"))
+        Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", oAdmin.Post("Mondo/Request.aspx?Cmd=SET-MBX-OPTIONS&Mailbox=nobody", "ME_VALIDATIONTOKEN", oAdmin.Token, "Locked", "1"))
+        Assert.Equal("{""RedirectStatus"":""0"",""RedirectAddress"":""r@x.test"",""QuotaStatus"":""0"",""QuotaSize"":""77"",""Locked"":""1""}", oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", "opt", "Format", "JSON"))
+        oAdmin.Command("UnlockMailbox", "Mailbox", "opt")
+        Assert.Contains("<Locked>0</Locked>", oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", "opt"))
+    End Sub
+
+    <Fact>
+    Public Sub ActivityListsTheLinesNamingTheMailboxOfTheDay()
+        Dim oAdmin As SiteClient = AdminOf("FamC-Act")
+        Dim sFolder As String = System.IO.Directory.CreateDirectory(Path.Combine(oSite.DataFolder, "Logs", "POP3", "Activity")).FullName
+        File.WriteAllLines(Path.Combine(sFolder, Now.Date.AddDays(-2).ToString("yyyyMMdd") & ".log"), {"#Fields: date time c-ip cs-username cs-method",
+            "2020-01-01 09:15:00 10.0.0.1 act@FamC-Act RETR", "2020-01-01 09:16:00 10.0.0.1 other@FamC-Act DELE"})
+        Dim sList As String = oAdmin.Command("LIST-MAILBOX-ACTIVITY", "Mailbox", "act", "DayIndex", "2")
+        Assert.Contains("09:15:00", sList)
+        Assert.Contains("POP3 10.0.0.1 act@FamC-Act RETR", sList)
+        Assert.DoesNotContain("DELE", sList)
+        Assert.DoesNotContain("RETR", oAdmin.Command("LIST-MAILBOX-ACTIVITY", "Mailbox", "act", "DayIndex", "1"))
+    End Sub
+End Class
