@@ -17,7 +17,7 @@
             if (sType != 'REMOVE') { alert(sId); return; }
             if (!confirm('<%= uscToken.GetText("[ME_TXT-Delete]") %> ' + sId + '?')) return;
             var oRequest = new XMLHttpRequest();
-            oRequest.open('GET', 'Request.aspx?Cmd=DELETE-MBX&Mailbox=' + encodeURIComponent(sId) + '&ME_VALIDATIONTOKEN=<%= Session["ME_VALIDATIONTOKEN"] %>');
+            oRequest.open('GET', 'Request.aspx?Cmd=DELETE-MBX&Postoffice=' + encodeURIComponent('<%= Session["AUTH_ACCOUNT"] %>') + '&Mailbox=' + encodeURIComponent(sId) + '&ME_VALIDATIONTOKEN=<%= Session["ME_VALIDATIONTOKEN"] %>');
             oRequest.onload = function () { for (var s in MessageLists) MessageList_Refresh(s); };
             oRequest.send();
         };
