@@ -128,6 +128,7 @@ Public Class MailboxTests
         Dim oAdmin As SiteClient = AdminOf("FamC-Page")
         SetOption(oAdmin, "CanEditMailboxes", "1")
         SetOption(oAdmin, "MaxMailboxes", "5")
+        Assert.Contains("<VALUE>5</VALUE>", oAdmin.Command("GET-PO-OPTION", "Option", "WebAdmin-MaxMailboxes"))
         Dim sPage As String = Page(oAdmin, "UserList.aspx")
         Assert.Contains("You are able to configure a maximum of 5 mailboxes.", sPage)
         Assert.Contains("onclick=""alert(&#39;You are not licensed to use this feature!&#39;);""", sPage)
