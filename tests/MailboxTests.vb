@@ -155,7 +155,7 @@ Public Class MailboxTests
     Public Sub ActivityListsTheLinesNamingTheMailboxOfTheDay()
         Dim oAdmin As SiteClient = AdminOf("FamC-Act")
         Dim sFolder As String = System.IO.Directory.CreateDirectory(Path.Combine(oSite.DataFolder, "Logs", "POP3", "Activity")).FullName
-        File.WriteAllLines(Path.Combine(sFolder, Now.Date.AddDays(-2).ToString("yyyyMMdd") & ".log"), {"#Fields: date time c-ip cs-username cs-method",
+        File.WriteAllLines(Path.Combine(sFolder, Now.Date.AddDays(-2).ToString("yyMMdd") & ".log"), {"#Fields: date time c-ip cs-username cs-method",
             "2020-01-01 09:15:00 10.0.0.1 act@FamC-Act RETR", "2020-01-01 09:16:00 10.0.0.1 other@FamC-Act DELE"})
         Dim sList As String = oAdmin.Command("LIST-MAILBOX-ACTIVITY", "Mailbox", "act", "DayIndex", "2")
         Assert.Contains("09:15:00", sList)

@@ -1,6 +1,6 @@
 ' Replacement of the server's mailbox options (kept as SystemOption values of scope Mailbox, query
 ' "mailbox@postoffice"), its address maps (the AddressMaps table) and its activity report (read from
-' the services' W3C activity logs, one file yyyyMMdd.log a day).
+' the services' W3C activity logs, one file yyMMdd.log a day).
 Imports System.Collections.Specialized
 Imports System.Xml
 Imports System.Security
@@ -124,7 +124,7 @@ Namespace CylaTia.Administration
             oTable.Columns.Add("Time", GetType(String))
             oTable.Columns.Add("Description", GetType(String))
             Dim sAddress As String = Mailbox & "@" & Postoffice
-            Dim sFile As String = Now.Date.AddDays(-iDayIndex).ToString("yyyyMMdd") & ".log"
+            Dim sFile As String = Now.Date.AddDays(-iDayIndex).ToString("yyMMdd") & ".log"
             Dim sLogs As String = RegistryAccess.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Logging Directory", "", "")
             If Not System.IO.Directory.Exists(sLogs) Then Return
             For Each sService As String In System.IO.Directory.GetDirectories(sLogs).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s)
