@@ -37,6 +37,8 @@ function MessageList_Render(sId, oXml) {
     for (var i = iFirst; i < iEnd; i++) {
         var oElement = aElements[i], oRow = oBody.insertRow(-1), oActions = null;
         oRow.setAttribute('data-id', oElement.getAttribute('ID'));
+        if (i == iFirst) { var oIdHeading = document.createElement('th'); oIdHeading.textContent = 'ID'; oHead.appendChild(oIdHeading); }
+        oRow.insertCell(-1).textContent = oElement.getAttribute('ID');
         for (var oChild = oElement.firstElementChild; oChild; oChild = oChild.nextElementSibling) {
             if (oChild.tagName == 'ACTION') {
                 if (!oActions) oActions = oRow.insertCell(-1);
