@@ -59,7 +59,7 @@ Public Class FamilyBTests
 
     <Fact>
     Public Sub UserMailboxIsRefusedAdministratorCommands()
-        oSite.AddRows("Logins", {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}, {"CylaTia", "familyb-user", "userpw", "USER", "1", "Family B user", ""})
+        oSite.AddLogin("CylaTia", "familyb-user", "userpw", "USER")
         Dim oClient As SiteClient = oSite.NewClient()
         Assert.Contains("""AuthenticationResult"":1", oClient.Login("familyb-user@CylaTia", "userpw"))
         Dim sAnswer As String = oClient.Command("LOGOUT")

@@ -14,7 +14,8 @@ Public Class FamilyDTests
             If Not oSeeded.Add(oSite.DataFolder) Then Return
             Dim asGroup() As String = {"AccountName", "GroupName", "GroupStatus", "RecipientAddress"}
             Dim asList() As String = {"AccountName", "ListName", "Description", "ListStatus", "ListType", "Password", "SubScriptionMode"}
-            oSite.AddRows("Logins", {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}, {"FamD", "boss", "pw", "ADMIN", "1", "", ""}, {"FamDX", "boss", "pw", "ADMIN", "1", "", ""})
+            oSite.AddLogin("FamD", "boss", "pw", "ADMIN")
+            oSite.AddLogin("FamDX", "boss", "pw", "ADMIN")
             oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "FamD", "WebAdmin-CanEditDomains", "0"}, {"1", "FamD", "WebAdmin-CanEditDirectoryEntries", "0"},
                           {"1", "FamD", "WebAdmin-CanEditLists", "0"}, {"1", "FamDX", "WebAdmin-Feature-groups", "0"}, {"1", "FamDX", "WebAdmin-Feature-lists", "0"})
             oSite.AddRows("Domains", {"DomainID", "AccountName", "DomainName", "Status", "RedirectionStatus", "RedirectionHosts"}, {"famd1", "FamD", "famd-b.example", "1", "0", ""}, {"famd2", "FamD", "famd-a.example", "0", "1", "relay.example"})
@@ -44,9 +45,6 @@ Public Class FamilyDTests
         oTable.WriteXml(Path.Combine(oSite.DataFolder, "Registry.xml"), XmlWriteMode.WriteSchema)
     End Sub
 
-    Private Shared Function Ids(ByVal sXml As String) As String
-        Return String.Join(",", Regex.Matches(sXml, "<ELEMENT ID=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
-    End Function
 
     ''' <summary>The page's Add button and its list's actions follow the right to edit (SYSADMIN always has it, boss@FamD not).</summary>
     <Theory>
@@ -60,7 +58,7 @@ Public Class FamilyDTests
         Assert.Equal(bEdit, sButton.Contains("ShowWindow("))
         Assert.Equal(Not bEdit, sButton.Contains("disabled"))
         Dim sXml As String = oClient.Command(sCmd, "Postoffice", "FamD")
-        Assert.Equal(sIds, Ids(sXml))
+        Assert.Equal(sIds, SiteClient.Ids(sXml))
         Assert.Contains("<ACTION TYPE=""" & If(bEdit, "EDIT", "VIEW") & """>", sXml)
         Assert.Contains(If(sCmd = "LIST-DOMAINS", "<REDIRECTION_STATUS>1</REDIRECTION_STATUS>" & vbNewLine & "<REDIRECTION_HOSTS><![CDATA[relay.example]]>", "<DISPLAY_NAME><![CDATA[Jörg]]>"), sXml)
     End Sub
@@ -183,7 +181,7 @@ Public Class FamilyDTests
             Return
         End If
         Assert.Contains("PAGE=""3"" ITEMS_CURRENT_PAGE=""1"" TOP_INDEX=""1"" IPP=""1"" TOTAL_ITEMS=""5""", sXml)
-        Assert.Equal("grp4,grp3,grp2", Ids(sXml))
+        Assert.Equal("grp4,grp3,grp2", SiteClient.Ids(sXml))
         Assert.Contains("<ACTION TYPE=""" & sAction & """>", sXml)
         Assert.Equal(sAction <> "VIEW", sXml.Contains("<ACTION TYPE=""REMOVE"">"))
     End Sub

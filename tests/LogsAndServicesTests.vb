@@ -36,7 +36,7 @@ Public Class LogsAndServicesTests
     ''' <summary>Logs in as the ADMIN of postoffice FamI.</summary>
     Private Function PostofficeAdmin() As SiteClient
         If Not File.ReadAllText(Path.Combine(oSite.DataFolder, "Logins.xml")).Contains("<Postoffice>FamI</Postoffice>") Then
-            oSite.AddRows("Logins", {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}, {"FamI", "boss", "famipw", "ADMIN", "1", "", ""})
+            oSite.AddLogin("FamI", "boss", "famipw", "ADMIN")
         End If
         Dim oClient As SiteClient = oSite.NewClient()
         oClient.Login("boss@FamI", "famipw")

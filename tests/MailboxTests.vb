@@ -38,9 +38,6 @@ Public Class MailboxTests
         Return oClient.Get("Mondo/" & sPage & "?ME_VALIDATIONTOKEN=" & oClient.Token)
     End Function
 
-    Private Shared Function Ids(ByVal sList As String) As String
-        Return String.Join(",", Regex.Matches(sList, "<ELEMENT ID=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
-    End Function
 
     <Fact>
     Public Sub PostofficesAreAddedListedAndRemovedBySysadminOnly()
@@ -74,7 +71,7 @@ Public Class MailboxTests
         Assert.Contains("<DisplayName>Alice Add</DisplayName>", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))
 
         oAdmin.Command("DELETE-MBX", "Mailbox", "alice")
-        Assert.Equal("ADMIN", Ids(oAdmin.Command("LIST-MAILBOXES")))
+        Assert.Equal("ADMIN", SiteClient.Ids(oAdmin.Command("LIST-MAILBOXES")))
         Assert.DoesNotContain("alice", oAdmin.Command("LIST-ADDRESS-MAPS", "Mailbox", "alice"))
         Assert.DoesNotContain("Alice Add", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))
     End Sub
@@ -110,7 +107,7 @@ Public Class MailboxTests
             AddMailbox(oAdmin, "FamC-List", sMailbox)
         Next
         SetOption(oAdmin, "CanEditMailboxes", "1")
-        Assert.Equal("k3,k2,k1", Ids(oAdmin.Command("LIST-MAILBOXES", "Filter", "k", "SortOrder", "Desc")))
+        Assert.Equal("k3,k2,k1", SiteClient.Ids(oAdmin.Command("LIST-MAILBOXES", "Filter", "k", "SortOrder", "Desc")))
         Assert.Contains("PAGE=""2"" TOP_INDEX=""0"" ITEMS_CURRENT_PAGE=""2"" IPP=""2"" TOTAL_ITEMS=""5""", oAdmin.Command("LIST-MAILBOXES", "IPP", "2", "Page", "2"))
         ' A SYSADMIN row may only be viewed; the rest refer to the refused licence.
         Dim sRoot As String = oAdmin.Command("LIST-MAILBOXES", "Filter", "root")

@@ -22,13 +22,10 @@ Public Class MessageFilterTests
 
     ''' <summary>Adds a filter to a new postoffice of this test; answers its LIST-FILTERS row.</summary>
     Private Function AddFilter(ByVal sPostoffice As String, ByVal sName As String) As JObject
-        Assert.Equal("0", ReturnValue(oClient.Command("ADD-FILTER", "Postoffice", sPostoffice, "FilterName", sName, "FilterStatus", "on")))
+        Assert.Equal("0", SiteClient.ReturnValue(oClient.Command("ADD-FILTER", "Postoffice", sPostoffice, "FilterName", sName, "FilterStatus", "on")))
         Return Rows(sPostoffice).Last()
     End Function
 
-    Private Shared Function ReturnValue(ByVal sAnswer As String) As String
-        Return XElement.Parse(sAnswer).Element("RETURN_VALUE").Value
-    End Function
 
     ''' <summary>The Details of the rows of a filter table whose sColumn is sId, in their order.</summary>
     Private Function Details(ByVal sTable As String, ByVal sColumn As String, ByVal sId As String) As String
@@ -38,7 +35,7 @@ Public Class MessageFilterTests
     End Function
 
     Private Function PostCommand(ByVal sCommand As String, ByVal asQuery() As String, ByVal ParamArray asForm() As String) As String
-        Return ReturnValue(oClient.Post(oClient.CommandUrl(sCommand, asQuery), asForm))
+        Return SiteClient.ReturnValue(oClient.Post(oClient.CommandUrl(sCommand, asQuery), asForm))
     End Function
 
     <Fact>
@@ -52,7 +49,7 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub ListFiltersInAnotherFormatFails()
-        Assert.Equal("1", ReturnValue(oClient.Command("LIST-FILTERS", "Postoffice", "CylaTia", "Format", "XML")))
+        Assert.Equal("1", SiteClient.ReturnValue(oClient.Command("LIST-FILTERS", "Postoffice", "CylaTia", "Format", "XML")))
     End Sub
 
     <Fact>
@@ -71,7 +68,7 @@ Public Class MessageFilterTests
         oClient.Command("RENAME-FILTER", "Postoffice", sPo, "FilterEntryID", sFirst, "FilterName", "Renamed")
         oClient.Command("SET-STATE", "Postoffice", sPo, "Target", "filter", "State", "0", "FilterEntryId", sSecond)
         Assert.Equal("Renamed/1,Second/0,Third/1", Names(sPo))
-        Assert.Equal("0", ReturnValue(oClient.Command("SET-FILTER-POS", "Postoffice", sPo, "FilterEntryID", sFirst, "Pos", "2")))
+        Assert.Equal("0", SiteClient.ReturnValue(oClient.Command("SET-FILTER-POS", "Postoffice", sPo, "FilterEntryID", sFirst, "Pos", "2")))
         Assert.Equal("Second/0,Third/1,Renamed/1", Names(sPo))
         oClient.Command("DELETE-FILTER", "Postoffice", sPo, "FilterEntryID", sSecond)
         Assert.Equal("Third/1,Renamed/1", Names(sPo))
@@ -83,7 +80,7 @@ Public Class MessageFilterTests
     <InlineData("SET-FILTER-POS")>
     Public Sub UnknownFilterFails(ByVal sCommand As String)
         AddFilter("FamilyG-Unknown", "Kept")
-        Assert.Equal("1", ReturnValue(oClient.Command(sCommand, "Postoffice", "FamilyG-Unknown", "FilterEntryID", "nosuchfilter", "FilterName", "X", "Pos", "0")))
+        Assert.Equal("1", SiteClient.ReturnValue(oClient.Command(sCommand, "Postoffice", "FamilyG-Unknown", "FilterEntryID", "nosuchfilter", "FilterName", "X", "Pos", "0")))
         Assert.Equal("Kept", Rows("FamilyG-Unknown").Last()("Description").ToString())
     End Sub
 
@@ -100,7 +97,7 @@ Public Class MessageFilterTests
         oTable.ReadXml(Path.Combine(oSite.DataFolder, "FilterTasks.xml"))
         Dim sTaskA As String = oTable.Select("ActionId='" & sActionId & "' AND Details='TaskType=A'")(0)("TaskId")
         PostCommand("EDIT-FILTER-ACTION", asQuery.Concat({"TaskId", sTaskA}).ToArray(), "TaskType", "MOVE", "Folder", "Junk")
-        Assert.Equal("0", ReturnValue(oClient.Command("SET-TASK-POS", asQuery.Concat({"TaskId", sTaskA, "Pos", "2"}).ToArray())))
+        Assert.Equal("0", SiteClient.ReturnValue(oClient.Command("SET-TASK-POS", asQuery.Concat({"TaskId", sTaskA, "Pos", "2"}).ToArray())))
         Assert.Equal("TaskType=B,TaskType=C,TaskType=MOVE&Folder=Junk", Details("FilterTasks", "ActionId", sActionId))
         oClient.Command("SET-TASK-POS", asQuery.Concat({"TaskId", sTaskA, "RelPos", "-1"}).ToArray())
         Assert.Equal("TaskType=B,TaskType=MOVE&Folder=Junk,TaskType=C", Details("FilterTasks", "ActionId", sActionId))
@@ -147,6 +144,6 @@ Public Class MessageFilterTests
     Public Sub CheckFilterScript(ByVal sScript As String, ByVal sDescription As String)
         Dim sAnswer As String = oClient.Post(oClient.CommandUrl("CHECK-FILTER-SCRIPT"), "filterCriteriaScript", sScript.Replace("\n", vbLf))
         Assert.Contains(sDescription, XElement.Parse(sAnswer).Element("ERROR_DESCRIPTION").Value)
-        Assert.Equal(IIf(sDescription.StartsWith("Script"), "0", "1"), ReturnValue(sAnswer))
+        Assert.Equal(IIf(sDescription.StartsWith("Script"), "0", "1"), SiteClient.ReturnValue(sAnswer))
     End Sub
 End Class

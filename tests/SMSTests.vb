@@ -12,8 +12,8 @@ Public Class SMSTests
         Me.oSite = oSite
         If bSeeded Then Return
         bSeeded = True
-        Dim asLogin() As String = {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}
-        oSite.AddRows("Logins", asLogin, {"FamE", "ADMINE", "e-secret", "ADMIN", "1", "", ""}, {"FamEView", "ADMINE", "e-secret", "ADMIN", "1", "", ""})
+        oSite.AddLogin("FamE", "ADMINE", "e-secret", "ADMIN")
+        oSite.AddLogin("FamEView", "ADMINE", "e-secret", "ADMIN")
         oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "FamEView", "WebAdmin-CanEditMailboxes", "0"})
         oSite.AddRows("Domains", {"DomainID", "AccountName", "DomainName", "Status", "RedirectionStatus", "RedirectionHosts"},
                       {"E1", "FamE", "fame-one.test", "1", "0", ""}, {"E2", "FamE", "fame-two.test", "1", "0", ""}, {"E3", "FamEView", "fame-view.test", "1", "0", ""})

@@ -25,9 +25,6 @@ Public Class ServiceSettingsTests
         Return Regex.Match(sJson, """" & sControl & """:(""[^""]*""|\[[^\]]*\])").Groups(1).Value
     End Function
 
-    Private Shared Function ReturnValue(ByVal sAnswer As String) As String
-        Return XDocument.Parse(sAnswer).Root.Element("RETURN_VALUE").Value
-    End Function
 
     Private Shared Function ErrorDescription(ByVal sAnswer As String) As String
         Return String.Concat(XDocument.Parse(sAnswer).Root.Elements("ERROR_DESCRIPTION").Select(Function(o) o.Value))
@@ -51,7 +48,7 @@ Public Class ServiceSettingsTests
     Public Sub DialogLoadsAndSavesItsSettings(ByVal sPage As String, ByVal sControl As String, ByVal sValue As String)
         Dim oClient As SiteClient = SysadminClient()
         Assert.Contains("id=""" & sControl & """ name=""" & sControl & """", oClient.Get(sPage & ".aspx?ME_VALIDATIONTOKEN=" & oClient.Token))
-        Assert.Equal("0", ReturnValue(oClient.Post(oClient.CommandUrl("SET-SETTINGS"), sControl, sValue)))
+        Assert.Equal("0", SiteClient.ReturnValue(oClient.Post(oClient.CommandUrl("SET-SETTINGS"), sControl, sValue)))
         Assert.Equal("""" & sValue & """", Fetch(oClient, sControl))
     End Sub
 
@@ -64,14 +61,14 @@ Public Class ServiceSettingsTests
         Dim oClient As SiteClient = SysadminClient()
         Dim sBefore As String = Fetch(oClient, sControl)
         Dim sAnswer As String = oClient.Post(oClient.CommandUrl("SET-SETTINGS"), sControl, sValue)
-        Assert.Equal("1", ReturnValue(sAnswer))
+        Assert.Equal("1", SiteClient.ReturnValue(sAnswer))
         Assert.Equal(sError, ErrorDescription(sAnswer).Trim)
         Assert.Equal(sBefore, Fetch(oClient, sControl))
     End Sub
 
     <Fact>
     Public Sub AdminWhoIsNotSysadminGetsNothing()
-        oSite.AddRows("Logins", {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}, {"CylaTia", "hadmin", "hpass", "ADMIN", "1", "Family H admin", ""})
+        oSite.AddLogin("CylaTia", "hadmin", "hpass", "ADMIN")
         Dim oAdmin As SiteClient = oSite.NewClient()
         oAdmin.Login("hadmin@CylaTia", "hpass")
         Assert.Equal("", oAdmin.Command("FETCH-SETTINGS", "Controls", "ldapMaxResults"))
@@ -90,10 +87,10 @@ Public Class ServiceSettingsTests
     <InlineData("IPLIST-ADD", "Items=10.8.0.4&popIPAccess=0", "IPLIST-REMOVE", "popIPAccessAddresses=10.8.0.4&popIPAccess=1", "popIPAccessAddresses", "10.8.0.4", "popIPAccess", "0")>
     Public Sub AccessListChangesReadBack(ByVal sAdd As String, ByVal sAddPairs As String, ByVal sRemove As String, ByVal sRemovePairs As String, ByVal sList As String, ByVal sItem As String, ByVal sDefault As String, ByVal sDefaultValue As String)
         Dim oClient As SiteClient = SysadminClient()
-        Assert.Equal("0", ReturnValue(Run(oClient, sAdd, sAddPairs)))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, sAdd, sAddPairs)))
         Assert.Contains("""" & sItem & """", Fetch(oClient, sList))
         If sDefault <> "" Then Assert.Equal("""" & sDefaultValue & """", Fetch(oClient, sDefault))
-        Assert.Equal("0", ReturnValue(Run(oClient, sRemove, sRemovePairs)))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, sRemove, sRemovePairs)))
         Assert.DoesNotContain("""" & sItem & """", Fetch(oClient, sList))
         If sDefault <> "" Then Assert.NotEqual("""" & sDefaultValue & """", Fetch(oClient, sDefault))
     End Sub
@@ -105,7 +102,7 @@ Public Class ServiceSettingsTests
     <InlineData("BLOCKEDADDRESS-ADD", "Items=not an address", "1", "Not a valid address to block: not an address")>
     Public Sub AccessListErrors(ByVal sCommand As String, ByVal sPairs As String, ByVal sResult As String, ByVal sError As String)
         Dim sAnswer As String = Run(SysadminClient(), sCommand, sPairs)
-        Assert.Equal(sResult, ReturnValue(sAnswer))
+        Assert.Equal(sResult, SiteClient.ReturnValue(sAnswer))
         Assert.Equal(sError, ErrorDescription(sAnswer))
     End Sub
 
@@ -114,9 +111,9 @@ Public Class ServiceSettingsTests
         oSite.AddRows("AccessLists", {"List", "Item", "Permission"}, {"IPBLOCK", "10.8.0.6", "0"})
         Dim oClient As SiteClient = SysadminClient()
         Assert.Contains("""10.8.0.6""", Fetch(oClient, "smtpIPBlockList"))
-        Assert.Equal("0", ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
         Assert.DoesNotContain("10.8.0.6", Fetch(oClient, "smtpIPBlockList"))
-        Assert.Equal("1", ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
+        Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
     End Sub
 
     ''' <summary>The binding of h.example.test as "Application IPAddress Port", and its site's "Postoffice Skin Base Language".</summary>
@@ -131,13 +128,13 @@ Public Class ServiceSettingsTests
     Public Sub SiteHeadersAreAddedUpdatedAndDeleted()
         Dim oClient As SiteClient = SysadminClient()
         Dim sSite As String = "AppSite=WebAdmin&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=CylaTia&hostheaderSkin=Default&hostheaderBase=/&hostheaderLanguage=en"
-        Assert.Equal("1", ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=abc")))
-        Assert.Equal("0", ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=8181&hostheaderIPAddress=300.1.2.3")))
+        Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=abc")))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "ADD-SITEHEADER", sSite & "&hostheaderPort=8181&hostheaderIPAddress=300.1.2.3")))
         Assert.Equal("WebAdmin  8181 / CylaTia Default / en", SiteHeader())
-        Assert.Equal("0", ReturnValue(Run(oClient, "UPDATE-SITEHEADER", "AppSite=WebAdmin&key_hostheaderPort=8181&key_hostheaderHostName=h.example.test&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=HPost&hostheaderSkin=Blue&hostheaderBase=/h&hostheaderLanguage=de")))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "UPDATE-SITEHEADER", "AppSite=WebAdmin&key_hostheaderPort=8181&key_hostheaderHostName=h.example.test&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=HPost&hostheaderSkin=Blue&hostheaderBase=/h&hostheaderLanguage=de")))
         Assert.Equal("WebAdmin 10.8.0.7 8282 / HPost Blue /h de", SiteHeader())
-        Assert.Equal("1", ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderHostName=h.example.test")))
-        Assert.Equal("0", ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test")))
+        Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderHostName=h.example.test")))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test")))
         Assert.Equal("", SiteHeader())
     End Sub
 

@@ -66,6 +66,11 @@ Public Class SiteFixture
         oTable.WriteXml(sPath, XmlWriteMode.WriteSchema)
     End Sub
 
+    ''' <summary>Adds an enabled login (a row of the Logins table) without a two-factor key.</summary>
+    Public Sub AddLogin(ByVal sPostoffice As String, ByVal sMailbox As String, ByVal sPassword As String, ByVal sRights As String)
+        AddRows("Logins", {"Postoffice", "Username", "Password", "Rights", "Status", "Description", "TwoFactorKey"}, {sPostoffice, sMailbox, sPassword, sRights, "1", "", ""})
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", "-TERM " & oProcess.Id).WaitForExit()
         oProcess.WaitForExit(20000)
@@ -137,6 +142,16 @@ Public Class SiteClient
             sUrl &= "&" & Uri.EscapeDataString(asPairs(i)) & "=" & Uri.EscapeDataString(asPairs(i + 1))
         Next
         Return sUrl
+    End Function
+
+    ''' <summary>The IDs of the ELEMENTs of a list command's answer, joined with commas.</summary>
+    Public Shared Function Ids(ByVal sList As String) As String
+        Return String.Join(",", Text.RegularExpressions.Regex.Matches(sList, "<ELEMENT ID=""([^""]*)""").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
+    End Function
+
+    ''' <summary>The RETURN_VALUE of a command's RESULT answer.</summary>
+    Public Shared Function ReturnValue(ByVal sAnswer As String) As String
+        Return XElement.Parse(sAnswer).Element("RETURN_VALUE").Value
     End Function
 
     ''' <summary>Runs a Request.aspx command as a GET; answers its text.</summary>
