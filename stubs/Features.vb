@@ -110,7 +110,7 @@ Namespace CylaTia
 
         ''' <summary>1 when the service's kept state (the Services table) is running.</summary>
         Public Function GetServiceStatus(ByVal sServiceName As String, ByVal sMachineName As String) As Integer
-            For Each oRow As DataRow In DataStore.LoadTable("Services", "ShortName", "Status").Rows
+            For Each oRow As DataRow In Service.LoadServices().Rows
                 If String.Equals(oRow("ShortName"), sServiceName, StringComparison.OrdinalIgnoreCase) AndAlso oRow("Status") = "Running" Then Return 1
             Next
             Return 0

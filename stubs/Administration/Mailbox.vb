@@ -66,11 +66,7 @@ Namespace CylaTia.Administration
 
         ''' <summary>Forgets all of the mailbox's options.</summary>
         Public Shared Sub RemoveOptions(ByVal sPostoffice As String, ByVal sMailbox As String)
-            Dim oTable As DataTable = DataStore.LoadTable("Options", "Scope", "Query", "ValueName", "Value")
-            For Each oRow As DataRow In oTable.Select()
-                If oRow("Scope") = CStr(CInt(SystemOption.Options_Scope.Mailbox)) AndAlso String.Equals(oRow("Query"), sMailbox & "@" & sPostoffice, StringComparison.OrdinalIgnoreCase) Then oTable.Rows.Remove(oRow)
-            Next
-            DataStore.SaveTable(oTable)
+            SystemOption.RemoveOptions(SystemOption.Options_Scope.Mailbox, sMailbox & "@" & sPostoffice)
         End Sub
     End Class
 

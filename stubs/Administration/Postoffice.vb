@@ -39,11 +39,7 @@ Namespace CylaTia.Administration
             If oRows.Length = 0 Then Return False
             oTable.Rows.Remove(oRows(0))
             DataStore.SaveTable(oTable)
-            Dim oOptions As DataTable = DataStore.LoadTable("Options", "Scope", "Query", "ValueName", "Value")
-            For Each oRow As DataRow In oOptions.Select()
-                If oRow("Scope") = CStr(CInt(SystemOption.Options_Scope.Postoffice)) AndAlso String.Equals(oRow("Query"), sName, StringComparison.OrdinalIgnoreCase) Then oOptions.Rows.Remove(oRow)
-            Next
-            DataStore.SaveTable(oOptions)
+            SystemOption.RemoveOptions(SystemOption.Options_Scope.Postoffice, sName)
             If System.IO.Directory.Exists(MailFolder(sName)) Then System.IO.Directory.Delete(MailFolder(sName), True)
             Return True
         End Function

@@ -23,9 +23,13 @@ Namespace CylaTia.Administration
             Return SetState("Stopped", "stopped")
         End Function
 
+        Friend Shared Function LoadServices() As DataTable
+            Return DataStore.LoadTable("Services", "ShortName", "Status")
+        End Function
+
         Private Function SetState(ByVal sState As String, ByVal sEvent As String) As Integer
             If (New Features().GetServiceStatus(ShortName, "") = 1) = (sState = "Running") Then Return 0
-            Dim oTable As DataTable = DataStore.LoadTable("Services", "ShortName", "Status")
+            Dim oTable As DataTable = LoadServices()
             Dim oFound As DataRow = Nothing
             For Each oRow As DataRow In oTable.Rows
                 If String.Equals(oRow("ShortName"), ShortName, StringComparison.OrdinalIgnoreCase) Then oFound = oRow

@@ -16,6 +16,15 @@ Namespace CylaTia.Administration
             Return DataStore.LoadTable("Options", "Scope", "Query", "ValueName", "Value")
         End Function
 
+        ''' <summary>Forgets every option of one scope and query (a postoffice's or a mailbox's).</summary>
+        Friend Shared Sub RemoveOptions(ByVal eScope As Options_Scope, ByVal sQuery As String)
+            Dim oTable As DataTable = LoadOptions()
+            For Each oRow As DataRow In oTable.Select()
+                If oRow("Scope") = CStr(CInt(eScope)) AndAlso String.Equals(oRow("Query"), sQuery, StringComparison.OrdinalIgnoreCase) Then oTable.Rows.Remove(oRow)
+            Next
+            DataStore.SaveTable(oTable)
+        End Sub
+
         Private Function FindRow(ByVal oTable As DataTable) As DataRow
             For Each oRow As DataRow In oTable.Rows
                 If oRow("Scope") = CStr(CInt(Scope)) AndAlso String.Equals(oRow("Query"), Query, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(oRow("ValueName"), ValueName, StringComparison.OrdinalIgnoreCase) Then Return oRow
