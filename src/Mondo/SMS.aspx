@@ -20,6 +20,7 @@
         };
         function SMS_Sort(oEvent) {
             var oList = MessageLists['tblDirectories'], sField = oEvent.target.textContent;
+            if (sField != 'NUMBER' && sField != 'ADDRESS') return;
             var sOrder = oList.extra == '&SortField=' + sField + '&SortOrder=Asc' ? 'Desc' : 'Asc';
             oList.extra = '&SortField=' + sField + '&SortOrder=' + sOrder;
             oList.page = 1;
