@@ -25,7 +25,7 @@
             oRequest.open('POST', 'Mondo/Request.aspx?Cmd=LOGIN');
             oRequest.onload = function () {
                 var oAnswer = JSON.parse(oRequest.responseText);
-                var oToken = /(?:^|;\s*)ME_VALIDATIONTOKEN=([^;]*)/.exec(document.cookie);
+                var oToken = /(?:^|;\s*)WebAdminToken=([^;]*)/.exec(document.cookie);
                 if (oAnswer.AuthenticationResult == 1 && oToken) {
                     location.href = 'Mondo/Welcome.aspx?ME_VALIDATIONTOKEN=' + encodeURIComponent(oToken[1]);
                     return;

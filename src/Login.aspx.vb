@@ -6,8 +6,9 @@ Public Class Login
 
     ''' <summary>
     ''' Checks sUserName (mailbox@postoffice) and sPassword against the server's logins. On
-    ''' success it fills the session and hands the session's validation token to the browser in
-    ''' the ME_VALIDATIONTOKEN cookie; on failure oResult carries the translated reason.
+    ''' success it fills the session and hands the session's validation token to the login page in
+    ''' the WebAdminToken cookie (a name that the token check does not read); on failure oResult
+    ''' carries the translated reason.
     ''' </summary>
     Public Shared Sub ProcessLogin(ByVal oContext As HttpContext, ByVal oResult As Mondo.WebAdminLoginResult, ByVal sUserName As String, ByVal sPassword As String, ByVal sKey As String, ByVal sLanguage As String, ByVal sSkin As String, ByVal bRememberUser As Boolean, ByVal bMobile As Boolean)
         If String.IsNullOrEmpty(sLanguage) Then sLanguage = "en"
@@ -39,7 +40,7 @@ Public Class Login
         oSession("lang") = sLanguage
         oSession("skin") = VirtualPathUtility.ToAbsolute("~/Skins/" & sSkin & "/")
         oSession("ME_VALIDATIONTOKEN") = Guid.NewGuid().ToString("N")
-        oContext.Response.Cookies.Add(New HttpCookie("ME_VALIDATIONTOKEN", oSession("ME_VALIDATIONTOKEN")))
+        oContext.Response.Cookies.Add(New HttpCookie("WebAdminToken", oSession("ME_VALIDATIONTOKEN")))
 
         oResult.SetSuccess()
     End Sub

@@ -58,6 +58,14 @@ Public Class FamilyBTests
     End Sub
 
     <Fact>
+    Public Sub LoginCookiesDoNotStandInForTheTokenParameter()
+        Dim oClient As SiteClient = oSite.NewClient()
+        oClient.Login()
+        Assert.Contains("Requested method is invalid without token.", oClient.Get("Mondo/Request.aspx?Cmd=LIST-MAILBOXES"))
+        Assert.Contains("<ELEMENT ID=""SYSADMIN""", oClient.Command("LIST-MAILBOXES"))
+    End Sub
+
+    <Fact>
     Public Sub UserMailboxIsRefusedAdministratorCommands()
         oSite.AddLogin("CylaTia", "familyb-user", "userpw", "USER")
         Dim oClient As SiteClient = oSite.NewClient()

@@ -88,7 +88,7 @@ End Class
 
 ''' <summary>
 ''' Speaks to the site as the pages' script does: one cookie session, and the validation token
-''' that the login hands to the browser (its ME_VALIDATIONTOKEN cookie).
+''' that the login hands to the browser (its WebAdminToken cookie).
 ''' </summary>
 Public Class SiteClient
     Public ReadOnly Http As HttpClient
@@ -103,7 +103,7 @@ Public Class SiteClient
 
     Public ReadOnly Property Token As String
         Get
-            Dim oCookie As Cookie = Cookies.GetCookies(New Uri(sBaseUrl))("ME_VALIDATIONTOKEN")
+            Dim oCookie As Cookie = Cookies.GetCookies(New Uri(sBaseUrl))("WebAdminToken")
             If oCookie Is Nothing Then Return ""
             Return oCookie.Value
         End Get
