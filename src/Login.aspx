@@ -9,7 +9,7 @@
 <body>
     <form id="frmLogin" onsubmit="return Login_Submit();">
         <table>
-            <tr><td class="ME_FieldLabel">Mailbox</td><td><input type="text" id="txtUsername" name="txtUsername" placeholder="mailbox@postoffice" /></td></tr>
+            <tr><td class="ME_FieldLabel">Mailbox</td><td><input type="text" id="txtUsername" name="txtUsername" value="<%: RememberedUser %>" placeholder="mailbox@postoffice" /></td></tr>
             <tr><td class="ME_FieldLabel">Password</td><td><input type="password" id="txtPassword" name="txtPassword" /></td></tr>
             <tr id="rowKey" style="display:none"><td class="ME_FieldLabel">Key</td><td><input type="text" id="txtKey" name="txtKey" autocomplete="off" /><br /><img id="imgQRCode" alt="" style="display:none" /></td></tr>
             <tr><td class="ME_FieldLabel">Language</td><td><select id="ddlLanguages" name="ddlLanguages"><option value="en">English</option></select></td></tr>

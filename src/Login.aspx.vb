@@ -4,11 +4,20 @@
 Public Class Login
     Inherits System.Web.UI.Page
 
+    ''' <summary>The mailbox name (mailbox@postoffice) that a login with Remember me left on this browser.</summary>
+    Public ReadOnly Property RememberedUser As String
+        Get
+            If Request.Cookies("RememberedUser") Is Nothing Then Return ""
+            Return Request.Cookies("RememberedUser").Value
+        End Get
+    End Property
+
     ''' <summary>
     ''' Checks sUserName (mailbox@postoffice) and sPassword against the server's logins. On
-    ''' success it fills the session and hands the session's validation token to the login page in
-    ''' the WebAdminToken cookie (a name that the token check does not read); on failure oResult
-    ''' carries the translated reason.
+    ''' success it fills the session, hands the session's validation token to the login page in
+    ''' the WebAdminToken cookie (a name that the token check does not read), and remembers or
+    ''' forgets sUserName in the lasting RememberedUser cookie as bRememberUser says; on failure
+    ''' oResult carries the translated reason.
     ''' </summary>
     Public Shared Sub ProcessLogin(ByVal oContext As HttpContext, ByVal oResult As Mondo.WebAdminLoginResult, ByVal sUserName As String, ByVal sPassword As String, ByVal sKey As String, ByVal sLanguage As String, ByVal sSkin As String, ByVal bRememberUser As Boolean, ByVal bMobile As Boolean)
         If String.IsNullOrEmpty(sLanguage) Then sLanguage = "en"
@@ -41,6 +50,7 @@ Public Class Login
         oSession("skin") = VirtualPathUtility.ToAbsolute("~/Skins/" & sSkin & "/")
         oSession("ME_VALIDATIONTOKEN") = Guid.NewGuid().ToString("N")
         oContext.Response.Cookies.Add(New HttpCookie("WebAdminToken", oSession("ME_VALIDATIONTOKEN")))
+        oContext.Response.Cookies.Add(New HttpCookie("RememberedUser", sMailbox & "@" & sPostoffice) With {.Expires = If(bRememberUser, Now.AddYears(1), Now.AddYears(-1))})
 
         oResult.SetSuccess()
     End Sub

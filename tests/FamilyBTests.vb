@@ -66,6 +66,16 @@ Public Class FamilyBTests
     End Sub
 
     <Fact>
+    Public Sub RememberMeKeepsTheMailboxNameUntilALoginWithoutIt()
+        Dim oClient As SiteClient = oSite.NewClient()
+        oClient.Post("Mondo/Request.aspx?Cmd=LOGIN", "txtUsername", "SYSADMIN@CylaTia", "txtPassword", "admin", "chkRemember", "on")
+        Assert.Contains("value=""SYSADMIN@CylaTia""", oClient.Get("Login.aspx"))
+        oClient.Login()
+        Assert.Null(oClient.Cookies.GetCookies(New Uri(oSite.BaseUrl))("RememberedUser"))
+        Assert.Contains("name=""txtUsername"" value=""""", oClient.Get("Login.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub UserMailboxIsRefusedAdministratorCommands()
         oSite.AddLogin("CylaTia", "familyb-user", "userpw", "USER")
         Dim oClient As SiteClient = oSite.NewClient()
