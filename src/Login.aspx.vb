@@ -50,7 +50,7 @@ Public Class Login
         oSession("skin") = VirtualPathUtility.ToAbsolute("~/Skins/" & sSkin & "/")
         oSession("ME_VALIDATIONTOKEN") = Guid.NewGuid().ToString("N")
         oContext.Response.Cookies.Add(New HttpCookie("WebAdminToken", oSession("ME_VALIDATIONTOKEN")))
-        oContext.Response.Cookies.Add(New HttpCookie("RememberedUser", sMailbox & "@" & sPostoffice) With {.Expires = If(bRememberUser, Now.AddYears(1), Now.AddYears(-1))})
+        oContext.Response.Cookies.Add(New HttpCookie("RememberedUser", oSession("LoginID")) With {.Expires = If(bRememberUser, Now.AddYears(1), Now.AddYears(-1))})
 
         oResult.SetSuccess()
     End Sub
