@@ -24,8 +24,12 @@ Public Class MailboxTests
         Return oClient
     End Function
 
-    Private Shared Sub SetOption(ByVal oClient As SiteClient, ByVal sName As String, ByVal sValue As String)
-        Assert.Contains(OK, oClient.Command("SET-PO-OPTION", "Option", "WebAdmin-" & sName, "Value", sValue))
+    ''' <summary>SET-PO-OPTION is a SYSADMIN's, for its own postoffice: sets the option as the postoffice's SYSADMIN "root", made if new.</summary>
+    Private Sub SetOption(ByVal sPostoffice As String, ByVal sName As String, ByVal sValue As String)
+        AddMailbox(Sysadmin(), sPostoffice, "root", "Rights", "SYSADMIN")
+        Dim oRoot As SiteClient = oSite.NewClient()
+        oRoot.Login("root@" & sPostoffice, "pw")
+        Assert.Contains(OK, oRoot.Command("SET-PO-OPTION", "Option", "WebAdmin-" & sName, "Value", sValue))
     End Sub
 
     ''' <summary>Posts ADD-MBX as the wizard's form does.</summary>
@@ -92,8 +96,8 @@ Public Class MailboxTests
     <InlineData("0", "-1", "<QuotaStatus>0</QuotaStatus>")>
     Public Sub QuotaFollowsThePostofficeOptions(ByVal sCanEditSize As String, ByVal sDefaultSize As String, ByVal sOptions As String)
         Dim oAdmin As SiteClient = AdminOf("FamC-Quota")
-        SetOption(oAdmin, "CanEditMailboxSize", sCanEditSize)
-        SetOption(oAdmin, "DefaultMailboxSize", sDefaultSize)
+        SetOption("FamC-Quota", "CanEditMailboxSize", sCanEditSize)
+        SetOption("FamC-Quota", "DefaultMailboxSize", sDefaultSize)
         Dim sMailbox As String = "q" & sCanEditSize & sDefaultSize
         Assert.Contains(OK, AddMailbox(oAdmin, "FamC-Quota", sMailbox, "QuotaStatus", "1", "QuotaSize", "40"))
         Assert.Contains(sOptions, oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", sMailbox))
@@ -106,7 +110,7 @@ Public Class MailboxTests
         For Each sMailbox As String In {"k1", "k2", "k3"}
             AddMailbox(oAdmin, "FamC-List", sMailbox)
         Next
-        SetOption(oAdmin, "CanEditMailboxes", "1")
+        SetOption("FamC-List", "CanEditMailboxes", "1")
         Assert.Equal("k3,k2,k1", SiteClient.Ids(oAdmin.Command("LIST-MAILBOXES", "Filter", "k", "SortOrder", "Desc")))
         Assert.Contains("PAGE=""2"" TOP_INDEX=""0"" ITEMS_CURRENT_PAGE=""2"" IPP=""2"" TOTAL_ITEMS=""5""", oAdmin.Command("LIST-MAILBOXES", "IPP", "2", "Page", "2"))
         ' A SYSADMIN row may only be viewed; the rest refer to the refused licence.
@@ -114,7 +118,7 @@ Public Class MailboxTests
         Assert.Equal(1, Regex.Matches(sRoot, "<ACTION TYPE=""VIEW"">").Count)
         Assert.DoesNotContain("ALERT", sRoot)
         Assert.Equal(2, Regex.Matches(oAdmin.Command("LIST-MAILBOXES", "Filter", "k1"), "<ACTION TYPE=""ALERT"">").Count)
-        SetOption(oAdmin, "CanEditMailboxes", "0")
+        SetOption("FamC-List", "CanEditMailboxes", "0")
         Dim sAll As String = oAdmin.Command("LIST-MAILBOXES")
         Assert.Equal(5, Regex.Matches(sAll, "<ACTION TYPE=""VIEW"">").Count)
         Assert.DoesNotContain("ALERT", sAll)
@@ -123,14 +127,15 @@ Public Class MailboxTests
     <Fact>
     Public Sub UserListShowsTheMaximumAndTheAddButtonByRights()
         Dim oAdmin As SiteClient = AdminOf("FamC-Page")
-        SetOption(oAdmin, "CanEditMailboxes", "1")
-        SetOption(oAdmin, "MaxMailboxes", "5")
+        SetOption("FamC-Page", "CanEditMailboxes", "1")
+        SetOption("FamC-Page", "MaxMailboxes", "5")
+        Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", oAdmin.Command("SET-PO-OPTION", "Option", "WebAdmin-MaxMailboxes", "Value", "50"))
         Assert.Contains("<VALUE>5</VALUE>", oAdmin.Command("GET-PO-OPTION", "Option", "WebAdmin-MaxMailboxes"))
         Dim sPage As String = Page(oAdmin, "UserList.aspx")
         Assert.Contains("You are able to configure a maximum of 5 mailboxes.", sPage)
         Assert.Contains("onclick=""alert(&#39;You are not licensed to use this feature!&#39;);""", sPage)
         Assert.Contains("Cmd=DELETE-MBX", sPage)
-        SetOption(oAdmin, "CanEditMailboxes", "0")
+        SetOption("FamC-Page", "CanEditMailboxes", "0")
         Assert.Matches("<input type=""button"" id=""[^""]*btnAdd""[^>]*disabled=""disabled""", Page(oAdmin, "UserList.aspx"))
         Assert.DoesNotContain("maximum of", Page(Sysadmin(), "UserList.aspx"))
     End Sub

@@ -130,6 +130,23 @@ Public Class MessageFilterTests
         Assert.Equal("Standard", Rows(sPo)(0)("FilterType").ToString())
     End Sub
 
+    <Fact>
+    Public Sub AdminWhoIsNotSysadminChangesNoScriptOrRule()
+        Dim sPo As String = "FamilyG-Admin"
+        Dim sCriteriaId As String = AddFilter(sPo, "Guarded")("CriteriaId")
+        Assert.Equal("0", PostCommand("EDIT-FILTER-RULE", {"Postoffice", sPo, "CriteriaId", sCriteriaId, "RuleId", ""}, "Field", "Subject"))
+        oSite.AddLogin("CylaTia", "gadmin", "gpass", "ADMIN")
+        Dim oAdmin As SiteClient = oSite.NewClient()
+        oAdmin.Login("gadmin@CylaTia", "gpass")
+        Dim asQuery() As String = {"Postoffice", sPo, "CriteriaId", sCriteriaId, "RuleId", ""}
+        Assert.Equal("1", SiteClient.ReturnValue(oAdmin.Post(oAdmin.CommandUrl("SAVE-FILTER-SCRIPT", asQuery), "filterCriteriaScript", "return true")))
+        Assert.Equal("1", SiteClient.ReturnValue(oAdmin.Command("SAVE-FILTER-SCRIPTED", asQuery)))
+        Assert.Equal("1", SiteClient.ReturnValue(oAdmin.Post(oAdmin.CommandUrl("EDIT-FILTER-RULE", asQuery), "Field", "From")))
+        Assert.False(File.Exists(Path.Combine(oSite.DataFolder, "Config", "Filters", sPo, sCriteriaId & ".txt")))
+        Assert.Equal("Standard", Rows(sPo)(0)("FilterType").ToString())
+        Assert.Equal("Field=Subject", Details("FilterRules", "CriteriaId", sCriteriaId))
+    End Sub
+
     <Theory>
     <InlineData("if (header(""Subject"") contains "":)"")\n  return true\nelse\n  return false\nendif", "Script Enumeration Successful")>
     <InlineData("# comment only", "The script is empty")>

@@ -74,9 +74,12 @@ Public Class ServiceSettingsTests
         Assert.Equal("", oAdmin.Command("FETCH-SETTINGS", "Controls", "ldapMaxResults"))
         Assert.Equal("", oAdmin.Post(oAdmin.CommandUrl("SET-SETTINGS"), "ldapMaxResults", "7"))
         Assert.Equal("SYSADMIN Required", ErrorDescription(Run(oAdmin, "IPLIST-ADD", "Items=10.9.9.9&smtpRelayAccess=1")))
+        oSite.AddRows("AccessLists", {"List", "Item", "Permission"}, {"IPBLOCK", "10.9.9.8", "0"})
+        Assert.Equal("1", SiteClient.ReturnValue(Run(oAdmin, "IPBLOCK-REMOVE", "Items=10.9.9.8")))
         Dim oClient As SiteClient = SysadminClient()
         Assert.Equal("""100""", Fetch(oClient, "ldapMaxResults"))
         Assert.DoesNotContain("10.9.9.9", Fetch(oClient, "smtpRelayAccessAddresses"))
+        Assert.Contains("""10.9.9.8""", Fetch(oClient, "smtpIPBlockList"))
     End Sub
 
     <Theory>

@@ -503,7 +503,9 @@ Public Class Request
                     Dim sError As String = ""
                     'save a scripted criteria
                     Dim sCriteriaScript As String = Me.Request.Item("filterCriteriaScript")
-                    If Not String.IsNullOrEmpty(sCriteriaId) Then
+                    If Not bSysadminUser Then
+                        oResult = RequestResult.Failure
+                    ElseIf Not String.IsNullOrEmpty(sCriteriaId) Then
                         Dim sScriptFile As String
                         sScriptFile = CylaTia.Administration.Filter.GetScriptPath(sCriteriaId, sPostoffice, False)
                         CylaTia.Administration.Filter.SaveScriptContents(sScriptFile, sCriteriaScript)
@@ -519,17 +521,25 @@ Public Class Request
                     'Save filter, flip filter to the appropriate mode and save any details
                     Dim sCriteriaId As String = Me.Request.Item("CriteriaId")
                     Dim sPostoffice As String = Me.Request.Item("Postoffice")
-                    CylaTia.Administration.Filter.DeActivateScript(sCriteriaId, True, sPostoffice)
+                    If bSysadminUser Then
+                        CylaTia.Administration.Filter.DeActivateScript(sCriteriaId, True, sPostoffice)
+                    Else
+                        oResult = RequestResult.Failure
+                    End If
 
-                    WriteStatusResponse(RequestResult.Success, Cmd)
+                    WriteStatusResponse(oResult, Cmd)
 
                 Case "SAVE-FILTER-SCRIPTED"
 
                     Dim sCriteriaId As String = Me.Request.Item("CriteriaId")
                     Dim sPostoffice As String = Me.Request.Item("Postoffice")
-                    CylaTia.Administration.Filter.ActivateScript(sCriteriaId, True, sPostoffice)
+                    If bSysadminUser Then
+                        CylaTia.Administration.Filter.ActivateScript(sCriteriaId, True, sPostoffice)
+                    Else
+                        oResult = RequestResult.Failure
+                    End If
 
-                    WriteStatusResponse(RequestResult.Success, Cmd)
+                    WriteStatusResponse(oResult, Cmd)
 
 
                 Case "CHECK-FILTER-SCRIPT"
@@ -553,7 +563,7 @@ Public Class Request
                     Dim sCriteriaId As String = Me.Request.Item("CriteriaId")
                     Dim sRuleId As String = Me.Request.Item("RuleId")
 
-                    If CylaTia.Administration.Criteria.EditFilterCriteria(Me.Request.Form, sCriteriaId, sRuleId, sPostoffice, sMailbox, "") <> 1 Then
+                    If Not bSysadminUser OrElse CylaTia.Administration.Criteria.EditFilterCriteria(Me.Request.Form, sCriteriaId, sRuleId, sPostoffice, sMailbox, "") <> 1 Then
                         oResult = RequestResult.Failure
                     End If
                     WriteStatusResponse(oResult, Cmd, strError)
@@ -599,15 +609,19 @@ Public Class Request
                     WriteStatusResponse(oResult, Cmd, ExtendedStatus.Description)
 
                 Case "IPBLOCK-REMOVE"
-                    Dim sItems As String = Me.Request.Item("Items")
-                    Dim items() As String = Split(sItems, ",")
-                    Dim item As String
-                    For Each item In items
-                        If Not CylaTia.Administration.SMTPAccess.RemoveIPFromBlockList(item) Then
-                            oResult = RequestResult.Failure
-                            Exit For
-                        End If
-                    Next
+                    If bSysadminUser Then
+                        Dim sItems As String = Me.Request.Item("Items")
+                        Dim items() As String = Split(sItems, ",")
+                        Dim item As String
+                        For Each item In items
+                            If Not CylaTia.Administration.SMTPAccess.RemoveIPFromBlockList(item) Then
+                                oResult = RequestResult.Failure
+                                Exit For
+                            End If
+                        Next
+                    Else
+                        oResult = RequestResult.Failure
+                    End If
                     WriteStatusResponse(oResult, Cmd)
 
                 Case "BLOCKEDADDRESS-REMOVE"
@@ -1291,7 +1305,7 @@ Public Class Request
                     oSystemOption.Query = gSelectedPostoffice
 
                     ' Return Code for option
-                    If oSystemOption.SetOption() <> 1 Then oResult = RequestResult.Failure
+                    If Not bSysadminUser OrElse oSystemOption.SetOption() <> 1 Then oResult = RequestResult.Failure
                     WriteStatusResponse(oResult, Cmd)
 
                 Case "GET-PO-OPTION" 'A sysadmin level function. If we plan to expand this beyond sysadmin, we will need to update the querystring here
