@@ -74,7 +74,8 @@ Public Class MailboxTests
         Assert.Contains("<RedirectAddress>a@b.test</RedirectAddress>", oAdmin.Command("GET-MBX-OPTIONS", "Mailbox", "alice"))
         Assert.Contains("<DisplayName>Alice Add</DisplayName>", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))
 
-        oAdmin.Command("DELETE-MBX", "Mailbox", "alice")
+        Assert.Contains(OK, oAdmin.Command("DELETE-MBX", "Mailbox", "alice"))
+        Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", oAdmin.Command("DELETE-MBX", "Mailbox", "alice"))
         Assert.Equal("ADMIN", SiteClient.Ids(oAdmin.Command("LIST-MAILBOXES")))
         Assert.DoesNotContain("alice", oAdmin.Command("LIST-ADDRESS-MAPS", "Mailbox", "alice"))
         Assert.DoesNotContain("Alice Add", File.ReadAllText(Path.Combine(oSite.DataFolder, "Directory.xml")))

@@ -119,11 +119,11 @@ Public Class ServiceSettingsTests
         Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "IPBLOCK-REMOVE", "Items=10.8.0.6")))
     End Sub
 
-    ''' <summary>The binding of h.example.test as "Application IPAddress Port", and its site's "Postoffice Skin Base Language".</summary>
-    Private Function SiteHeader() As String
-        Dim oRow As DataRow = ReadTable("WebBindings").Select("HostName = 'h.example.test'").FirstOrDefault
+    ''' <summary>The binding of sHost as "Application IPAddress Port", and its site's "Postoffice Skin Base Language".</summary>
+    Private Function SiteHeader(Optional ByVal sHost As String = "h.example.test") As String
+        Dim oRow As DataRow = ReadTable("WebBindings").Select("HostName = '" & sHost & "'").FirstOrDefault
         If oRow Is Nothing Then Return ""
-        Dim oSiteRow As DataRow = ReadTable("WebSites").Select("Header = ':h.example.test:'")(0)
+        Dim oSiteRow As DataRow = ReadTable("WebSites").Select("Header = ':" & sHost & ":'")(0)
         Return String.Join(" ", oRow.ItemArray.Where(Function(o, i) i <> 1)) & " / " & String.Join(" ", oSiteRow.ItemArray.Skip(1))
     End Function
 
@@ -136,9 +136,12 @@ Public Class ServiceSettingsTests
         Assert.Equal("WebAdmin  8181 / CylaTia Default / en", SiteHeader())
         Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "UPDATE-SITEHEADER", "AppSite=WebAdmin&key_hostheaderPort=8181&key_hostheaderHostName=h.example.test&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test&hostheaderDefaultPostoffice=HPost&hostheaderSkin=Blue&hostheaderBase=/h&hostheaderLanguage=de")))
         Assert.Equal("WebAdmin 10.8.0.7 8282 / HPost Blue /h de", SiteHeader())
-        Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderHostName=h.example.test")))
-        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h.example.test")))
-        Assert.Equal("", SiteHeader())
+        ' A new host name takes the site's settings with it.
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "UPDATE-SITEHEADER", "AppSite=WebAdmin&key_hostheaderPort=8282&key_hostheaderIPAddress=10.8.0.7&key_hostheaderHostName=h.example.test&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h2.example.test&hostheaderDefaultPostoffice=HPost&hostheaderSkin=Blue&hostheaderBase=/h&hostheaderLanguage=fr")))
+        Assert.Equal("WebAdmin 10.8.0.7 8282 / HPost Blue /h fr", SiteHeader("h2.example.test"))
+        Assert.Equal("1", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8181&hostheaderHostName=h2.example.test")))
+        Assert.Equal("0", SiteClient.ReturnValue(Run(oClient, "DELETE-SITEHEADER", "AppSite=WebAdmin&hostheaderPort=8282&hostheaderIPAddress=10.8.0.7&hostheaderHostName=h2.example.test")))
+        Assert.Equal("", SiteHeader("h2.example.test"))
     End Sub
 
     ''' <summary>Posts the footer form back (with its view state) through btnUpdate.</summary>

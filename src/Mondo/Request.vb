@@ -248,8 +248,8 @@ Public Class Request
         oResult = RequestResult.Success
         If Not (bAdminUser Or bSysadminUser) Then
             oResult = RequestResult.Failure
-            WriteStatusResponse(oResult, Cmd, strError)
             strError = "You must be an administrator to access these features"
+            WriteStatusResponse(oResult, Cmd, strError)
             Response.End()
         End If
 
@@ -436,6 +436,7 @@ Public Class Request
                         If Not String.IsNullOrEmpty(sActionId) And Not String.IsNullOrEmpty(sTaskId) Then
                             If Me.Request.ContentType.ToLower.Contains("form") Then
                                 Dim iReturnValue As Integer = CylaTia.Administration.Task.EditFilterAction(Me.Request.Form, sActionId, sTaskId, sPostoffice, sMailbox, "")
+                                If iReturnValue <> 1 Then oResult = RequestResult.Failure
                             Else
 
                                 oResult = RequestResult.Failure
@@ -864,7 +865,7 @@ Public Class Request
                             Dim sSiteLanguage = Me.Request.Item("hostheaderLanguage")
                             Dim sSkin As String = Me.Request.Item("hostheaderSkin")
                             Dim sBase As String = Me.Request.Item("hostheaderBase")
-                            UpdateSiteSettings(OldBindingDetails.sHostName, sDefaultPostoffice, sSkin, sBase, sSiteLanguage)
+                            UpdateSiteSettings(NewBindingDetails.sHostName, sDefaultPostoffice, sSkin, sBase, sSiteLanguage)
                         Else
                             oResult = RequestResult.Failure
                         End If
@@ -1063,6 +1064,7 @@ Public Class Request
                         If CylaTia.Clients.WebAdmin.User.Remove(Username, Postoffice) <> 1 Then
                             oResult = RequestResult.Failure
                         End If
+                        WriteStatusResponse(oResult, Cmd)
                     Else
                         WriteStatusResponse(13, Cmd, oLanguageTokens.GetTokenValue("[ME_TXT-YouMustEnterAValidMailboxName.]"))
                     End If
