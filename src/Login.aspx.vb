@@ -33,8 +33,7 @@ Public Class Login
 
         Dim sRights As String = ""
         If String.IsNullOrEmpty(sPassword) OrElse Not CylaTia.Administration.Login.Authenticate(sMailbox, sPostoffice, sPassword, sRights) Then
-            oResult.SetFailureCode("BadPassword")
-            oResult.SetFailureText(oResult.sFailureDescription, 3)
+            oResult.SetFailureCode("BadPassword", 3)
             Return
         End If
 
@@ -92,8 +91,7 @@ Public Class Login
         If String.IsNullOrEmpty(sKey) Then
             oResult.SetFailureCode("TwoFactorKeyRequired")
         Else
-            oResult.SetFailureCode("BadTwoFactorKey")
-            oResult.SetFailureText(oResult.sFailureDescription, 3)
+            oResult.SetFailureCode("BadTwoFactorKey", 3)
         End If
         Return False
     End Function

@@ -35,6 +35,7 @@ Public Class FamilyBTests
         Dim oClient As SiteClient = oSite.NewClient()
         Dim sAnswer As String = oClient.Login(sUserName, sPassword)
         Assert.Contains("""bReportLoginFailure"":true", sAnswer)
+        Assert.Contains("""AuthenticationResult"":3", sAnswer)
         Assert.Contains("""sFailureDescription"":""The mailbox or password is not correct.""", sAnswer)
         Assert.Equal("", oClient.Token)
     End Sub
@@ -158,6 +159,7 @@ Public Class FamilyBTwoFactorTests
         Dim oFirst As SiteClient = oSite.NewClient()
         Dim sOffer As String = oFirst.Login()
         Assert.Contains("""bPromptForKey"":true", sOffer)
+        Assert.Contains("""bReportLoginFailure"":true", sOffer)
         Assert.Contains("""KeyProvider"":""TOTP""", sOffer)
         Dim sSecret As String = Regex.Match(sOffer, """TOTPCode"":""([A-Z2-7]{32})""").Groups(1).Value
         Assert.Contains("""QRCodeURL"":""QRCode.aspx?Key=" & sSecret, sOffer)

@@ -22,8 +22,8 @@ Public Class WebAdminLoginResult
 
   ''' <summary>
   ''' Translates a failure code into the sLangId language. The tokens load once and are reused, so
-  ''' sLangId must be set before the first call. Only the failure text changes here; the failure
-  ''' flag and result code stay as they were.
+  ''' sLangId must be set before the first call. The failure is then recorded as SetFailureText
+  ''' records it.
   ''' </summary>
   Public Sub SetFailureCode(FailureCode As String, Optional iAuthenticationResult As Int32 = 0, Optional sSystemDescription As String = "")
 
@@ -42,7 +42,7 @@ Public Class WebAdminLoginResult
     ' With no translation, the raw code is shown instead.
     If String.IsNullOrEmpty(sUserMessage) Then sUserMessage = FailureCode
 
-    sFailureDescription = sUserMessage
+    SetFailureText(sUserMessage, iAuthenticationResult, sSystemDescription)
 
   End Sub
 
