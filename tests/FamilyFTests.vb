@@ -67,6 +67,9 @@ Public Class FamilyFTests
         Dim oDownload As HttpResponseMessage = PostBack(sUrl, "ddlCampaigns", "FamF-Autumn", "cmdDownloadCampaign", "Download campaign")
         Assert.Equal("attachment; filename=""FamF-Autumn.txt""", String.Join("", oDownload.Content.Headers.GetValues("Content-Disposition")))
         Assert.Equal(File.ReadAllText(Path.Combine(sCampaigns, "FamF-Autumn.txt")), Text(oDownload))
+        ' No process of this machine keeps the downloaded file open.
+        Dim oHandles As Process = Process.Start(New ProcessStartInfo("bash", "-c ""find /proc/[0-9]*/fd -lname '*/FamF-Autumn.txt' 2>/dev/null | wc -l""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Assert.Equal("0", oHandles.StandardOutput.ReadToEnd().Trim())
 
         sPage = Text(PostBack(sUrl, "ddlCampaigns", "FamF-Autumn", "cmdClearCampaign", "Clear campaign"))
         Assert.False(File.Exists(Path.Combine(sCampaigns, "FamF-Autumn.txt")))

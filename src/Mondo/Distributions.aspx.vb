@@ -76,6 +76,7 @@ Partial Public Class Distributions
         Try
             FileIO.FileSystem.DeleteFile(g_campaignDir & ddlCampaigns.SelectedValue & ".txt")
         Catch ex As Exception
+            litInstructions.Text &= ex.Message & "<BR>"
             Return
         End Try
 
@@ -115,10 +116,12 @@ Partial Public Class Distributions
 
         objInput = New System.IO.BinaryReader(System.IO.File.OpenRead(g_campaignDir & ddlCampaigns.SelectedValue & ".txt"))
 
-        If objInput.BaseStream.Length > 0 Then
-            Me.Page.Response.BinaryWrite(objInput.ReadBytes(CInt(objInput.BaseStream.Length)))
-            Me.Page.Response.End()
-        End If
+        Using objInput
+            If objInput.BaseStream.Length > 0 Then
+                Me.Page.Response.BinaryWrite(objInput.ReadBytes(CInt(objInput.BaseStream.Length)))
+                Me.Page.Response.End()
+            End If
+        End Using
     End Sub
 End Class
 End Namespace
