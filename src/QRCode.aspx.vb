@@ -66,7 +66,7 @@ Public Class QRCode
             iSize = 115
         End If
 
-        Dim sValue As String = "otpauth://totp/" & sDescription & "?secret=" & sKey
+        Dim sValue As String = "otpauth://totp/" & Uri.EscapeDataString(sDescription & "") & "?secret=" & sKey
 
         Dim bmp As Bitmap
 
@@ -76,6 +76,8 @@ Public Class QRCode
         Dim img As System.Drawing.Image = ResizeGraphic(bmp, iSize, iSize)
 
         img.Save(Context.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Jpeg)
+        img.Dispose()
+        bmp.Dispose()
 
     End Sub
 

@@ -58,7 +58,7 @@ Public Class DKIMNew
                     lRetVal = ValueTable.ValueTable_FindNextRow(hValueTable)
                 End While
 
-                If g_selectorList.Length > 0 Then g_selectorList.Remove(0, 1)
+                If g_selectorList.Length > 0 Then g_selectorList = g_selectorList.Remove(0, 1)
                 ValueTable.ValueTable_Close(hValueTable)
             End If
 

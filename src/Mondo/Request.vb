@@ -1993,7 +1993,7 @@ Public Class Request
                             If Not bDownloadZip Then
 
                                 Response.AddHeader("Content-Disposition", "attachment; filename=" & strFile)
-                                Response.AddHeader("Content-Length", strContents.Length.ToString)
+                                Response.AddHeader("Content-Length", Response.ContentEncoding.GetByteCount(strContents).ToString)
                                 Response.Write(strContents.ToString)
                             Else
                                 Dim stringMemoryStream = System.Text.Encoding.ASCII.GetBytes(strContents)
@@ -2239,6 +2239,7 @@ Public Class Request
             While Not (pStart.HasExited)
                 pStart.WaitForExit(1000)
             End While
+            pStart.Dispose()
 
             Dim sFilePath As String = ""
             'Need to read in the report output from the appropriate directory (temp or config)
@@ -3094,6 +3095,8 @@ Public Class Request
                     End If
                 End If
                 Response.BinaryWrite(oContactPhoto)
+                oBitmap.Dispose()
+                oStream.Dispose()
             Else
                 Response.ContentType = "image/jpeg"
                 Dim sImgSrc As String = CylaTia.WebPath.GetSkinFile(Session("Skin"), "contacts_default_img.jpg", Server)
@@ -3293,9 +3296,9 @@ Public Class Request
         Const TAG_AMP As String = "&amp;"
 
         'Replace invalid XML characters
+        strOriginal = Replace(strOriginal, "&", TAG_AMP)
         strOriginal = Replace(strOriginal, "<", TAG_LT)
         strOriginal = Replace(strOriginal, ">", TAG_GT)
-        strOriginal = Replace(strOriginal, "&", TAG_AMP)
         strOriginal = Replace(strOriginal, "'", "&apos;")
         strOriginal = Replace(strOriginal, """", "&quot;")
 

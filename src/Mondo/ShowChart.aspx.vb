@@ -216,12 +216,12 @@ Public Class HTMLGraph
         Next
         ' Example with the minimum at 300 and the maximum at 250. If the largest value is 1000,
         ' YScale becomes 0.25 and the tallest bar is 250 px. If the largest value is 40, YScale
-        ' becomes 7.5, and the maximum check compares 40 with 250, so the bar stays at 300 px.
+        ' becomes 7.5, then the maximum check sees a 300 px bar and brings YScale down to 6.25.
         If MaxVal > 0 Then
             'Set the scale so chart is at least Minimum Height
             If MinChartHeight > 0 And MinChartHeight > (MaxVal * YScale) Then YScale = MinChartHeight / MaxVal
             'Set the scale so chart is no more than Maximum Height
-            If MaxChartHeight > 0 AndAlso MaxVal > MaxChartHeight Then YScale = MaxChartHeight / MaxVal
+            If MaxChartHeight > 0 AndAlso MaxVal * YScale > MaxChartHeight Then YScale = MaxChartHeight / MaxVal
         End If
 
 
