@@ -3268,23 +3268,23 @@ Public Class Request
     End Function
 
     Private Function GetServiceStatus(ByRef strServiceName As String, ByRef strMachineName As String) As Boolean
-        Dim strThisServiceStatus As Integer
-        Dim Zobject As CylaTia.Features
-        Dim xboolReturn As Boolean
+        Dim iServiceStatus As Integer
+        Dim objFeatures As CylaTia.Features
+        Dim bReturn As Boolean
 
         Try
-            Zobject = New CylaTia.Features
+            objFeatures = New CylaTia.Features
             If Err.Number Then
                 GetServiceStatus = False
                 Exit Function
             End If
-            strThisServiceStatus = Zobject.GetServiceStatus(strServiceName, strMachineName)
-            xboolReturn = strThisServiceStatus = 1
+            iServiceStatus = objFeatures.GetServiceStatus(strServiceName, strMachineName)
+            bReturn = iServiceStatus = 1
         Catch ex As Exception
-            xboolReturn = False
+            bReturn = False
         End Try
 
-        GetServiceStatus = xboolReturn
+        GetServiceStatus = bReturn
 
     End Function
 
