@@ -650,41 +650,41 @@ Public Class Request
                             Dim items() As String = Split(sItems, ",")
                             Dim sPermissionValue As String = ""
                             Dim sPermissionValueType As String = Me.Request.Item("smtpRelayAccess")
-                            Dim sHandler As String = Me.Request.Item("smtpIPAccess")
-                            Dim sHandlerPop As String = Me.Request.Item("popIPAccess")
+                            Dim sSMTPPermission As String = Me.Request.Item("smtpIPAccess")
+                            Dim sPOPPermission As String = Me.Request.Item("popIPAccess")
 
-                            Dim sReinforcementsScheme As String = "RELAY"
+                            Dim sScheme As String = "RELAY"
                             Dim sHandlerName As String = ""
                             If String.IsNullOrEmpty(sPermissionValueType) = False Then
-                                sReinforcementsScheme = "RELAY"
+                                sScheme = "RELAY"
                                 sPermissionValue = sPermissionValueType
-                            ElseIf String.IsNullOrEmpty(sHandler) = False Then
-                                sReinforcementsScheme = "SMTP"
-                                sPermissionValue = sHandler
-                            ElseIf String.IsNullOrEmpty(sHandlerPop) = False Then
-                                sReinforcementsScheme = "POP"
-                                sPermissionValue = sHandlerPop
+                            ElseIf String.IsNullOrEmpty(sSMTPPermission) = False Then
+                                sScheme = "SMTP"
+                                sPermissionValue = sSMTPPermission
+                            ElseIf String.IsNullOrEmpty(sPOPPermission) = False Then
+                                sScheme = "POP"
+                                sPermissionValue = sPOPPermission
                             End If
 
                             Dim iPermissionValue As Integer = 1
                             'dev-1315
                             If IsNumeric(sPermissionValue) Then iPermissionValue = CLng(sPermissionValue)
 
-                            If sReinforcementsScheme = "POP" Then
+                            If sScheme = "POP" Then
                                 CylaTia.Administration.modConfig.SetPOPDefaultAccessAuthorization(iPermissionValue, sHandlerName)
                                 Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetPOPDefaultAccessAuthorization(sHandlerName)
                                 If iReturnPermission = iPermissionValue Then
-                                    CylaTia.Administration.POPAccess.AddAccessList(items, CylaTia.Administration.modConfig.GetRight(sReinforcementsScheme), iReturnPermission, "")
+                                    CylaTia.Administration.POPAccess.AddAccessList(items, CylaTia.Administration.modConfig.GetRight(sScheme), iReturnPermission, "")
                                 Else
                                     oResult = RequestResult.Failure
                                     strError = "Unable to set the default access"
                                 End If
                             Else
                                 'Adding relay ipaddresses
-                                CylaTia.Administration.modConfig.SetDefaultAccessAuthorization(iPermissionValue, sReinforcementsScheme, sHandlerName)
-                                Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetDefaultAccessAuthorization(sReinforcementsScheme, sHandlerName)
+                                CylaTia.Administration.modConfig.SetDefaultAccessAuthorization(iPermissionValue, sScheme, sHandlerName)
+                                Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetDefaultAccessAuthorization(sScheme, sHandlerName)
                                 If iReturnPermission = iPermissionValue Then
-                                    CylaTia.Administration.SMTPAccess.AddAccessList(items, CylaTia.Administration.modConfig.GetRight(sReinforcementsScheme), iReturnPermission, "")
+                                    CylaTia.Administration.SMTPAccess.AddAccessList(items, CylaTia.Administration.modConfig.GetRight(sScheme), iReturnPermission, "")
                                 Else
                                     oResult = RequestResult.Failure
                                     strError = "Unable to set the default access"
@@ -710,7 +710,7 @@ Public Class Request
                     If bSysadminUser Then
                         'for ip address removals, we can remove from POP/SMTP or Relay lists of IP addresses
                         'we need to declare an empty handler when working with Relay access
-                        Dim ssReinforcementScheme = "RELAY"
+                        Dim sScheme = "RELAY"
                         Dim sHandlerName = ""
                         Dim sPermission As String = ""
 
@@ -719,14 +719,14 @@ Public Class Request
                         If Not String.IsNullOrEmpty(sPermissionValueType) Then
                             Dim item = Me.Request.Item("Items")
                             sItems = Split(item, ",")
-                            ssReinforcementScheme = "RELAY"
+                            sScheme = "RELAY"
                             sPermission = sPermissionValueType
                         End If
 
                         If String.IsNullOrEmpty(sPermissionValueType) Then
                             sPermissionValueType = Me.Request.Item("smtpIPAccess")
                             If Not String.IsNullOrEmpty(sPermissionValueType) Then
-                                ssReinforcementScheme = "SMTP"
+                                sScheme = "SMTP"
                                 Dim item = Me.Request.Item("smtpIPAccessAddresses")
                                 If Not String.IsNullOrEmpty(item) Then
                                     sItems = Split(item, ",")
@@ -741,9 +741,9 @@ Public Class Request
                             sPermissionValueType = Me.Request.Item("popIPAccess")
                             If Not String.IsNullOrEmpty(sPermissionValueType) Then
                                 Dim sItem = Me.Request.Item("popIPAccessAddresses")
-                                ssReinforcementScheme = "POP"
+                                sScheme = "POP"
                                 If Not String.IsNullOrEmpty(sItem) Then
-                                    ssReinforcementScheme = "POP"
+                                    sScheme = "POP"
                                     sItems = Split(sItem, ",")
                                 Else
                                     strError = "Param Error"
@@ -762,21 +762,21 @@ Public Class Request
                         Dim iPermissionValue As Integer = 1
                         If IsNumeric(sPermission) Then iPermissionValue = CLng(sPermission)
 
-                        If ssReinforcementScheme = "POP" Then
+                        If sScheme = "POP" Then
                             CylaTia.Administration.modConfig.SetPOPDefaultAccessAuthorization(iPermissionValue, sHandlerName)
                             Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetPOPDefaultAccessAuthorization(sHandlerName)
                             If iReturnPermission = iPermissionValue Then
-                                CylaTia.Administration.POPAccess.RemoveAccessList(sItems, CylaTia.Administration.modConfig.GetRight(ssReinforcementScheme), iReturnPermission, "")
+                                CylaTia.Administration.POPAccess.RemoveAccessList(sItems, CylaTia.Administration.modConfig.GetRight(sScheme), iReturnPermission, "")
                             Else
                                 oResult = RequestResult.Failure
                                 strError = "Unable to set the default access"
                             End If
                         Else
                             'remove the default and switch
-                            CylaTia.Administration.modConfig.SetDefaultAccessAuthorization(iPermissionValue, ssReinforcementScheme, sHandlerName)
-                            Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetDefaultAccessAuthorization(ssReinforcementScheme, sHandlerName)
+                            CylaTia.Administration.modConfig.SetDefaultAccessAuthorization(iPermissionValue, sScheme, sHandlerName)
+                            Dim iReturnPermission As Integer = CylaTia.Administration.modConfig.GetDefaultAccessAuthorization(sScheme, sHandlerName)
                             If iReturnPermission = iPermissionValue Then
-                                CylaTia.Administration.SMTPAccess.RemoveAccessList(sItems, CylaTia.Administration.modConfig.GetRight(ssReinforcementScheme), iReturnPermission, "")
+                                CylaTia.Administration.SMTPAccess.RemoveAccessList(sItems, CylaTia.Administration.modConfig.GetRight(sScheme), iReturnPermission, "")
                             Else
                                 oResult = RequestResult.Failure
                                 strError = "Unable to set the default access"
