@@ -218,8 +218,8 @@ Public Class Request
 
         ' Language tokens file.
         Dim oRegistryAccess = New CylaTia.RegistryAccess
-        Dim oMondoTokens = oRegistryAccess.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Application Directory") & "\" & "WebAdmin-Mondo.net-tokens-" & Me.gSession_Lang & ".map"
-        oLanguageTokens = New CylaTia.Localization.LanguageTokens(oMondoTokens, False)
+        Dim sTokenFile = oRegistryAccess.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Application Directory") & "\" & "WebAdmin-Mondo.net-tokens-" & Me.gSession_Lang & ".map"
+        oLanguageTokens = New CylaTia.Localization.LanguageTokens(sTokenFile, False)
 
         gSelectedPostoffice = Session("AUTH_ACCOUNT")
         gSelectedMailbox = Session("AUTH_USERNAME")
@@ -807,8 +807,8 @@ Public Class Request
                                 Dim sBase As String = Me.Request.Item("hostheaderBase")
                                 Dim sCurrentApp As String = Me.Request.Item("AppSite")
                                 If String.IsNullOrEmpty(sCurrentApp) Then sCurrentApp = "WebMail"
-                                Dim stringIPAddress As System.Net.IPAddress = Nothing
-                                If System.Net.IPAddress.TryParse(oBindingDetails.sIPAddress, stringIPAddress) = False Then oBindingDetails.sIPAddress = ""
+                                Dim oIPAddress As System.Net.IPAddress = Nothing
+                                If System.Net.IPAddress.TryParse(oBindingDetails.sIPAddress, oIPAddress) = False Then oBindingDetails.sIPAddress = ""
 
                                 Dim iResult = CylaTia.Administration.Web.WebApplication.Settings.AddSiteHeader(sCurrentApp, oBindingDetails)
 
@@ -1829,10 +1829,10 @@ Public Class Request
                         Response.End()
 
                         Response.Write("[")
-                        Dim bNotFirst As Boolean = True
+                        Dim bFirst As Boolean = True
 
                         For Each oTrackResult As CylaTia.TrackMessageResult In oMsgResult
-                            If bNotFirst = False Then
+                            If bFirst = False Then
                                 Response.Write(",")
                             End If
                             Response.Write("{")
@@ -1843,7 +1843,7 @@ Public Class Request
 
 
                             Response.Write("}")
-                            bNotFirst = False
+                            bFirst = False
                         Next
 
                         Response.Write("]")
@@ -1996,12 +1996,12 @@ Public Class Request
                                 Response.AddHeader("Content-Length", Response.ContentEncoding.GetByteCount(strContents).ToString)
                                 Response.Write(strContents.ToString)
                             Else
-                                Dim stringMemoryStream = System.Text.Encoding.ASCII.GetBytes(strContents)
+                                Dim abContents = System.Text.Encoding.ASCII.GetBytes(strContents)
                                 Dim strZipFile As String = strFile.Split("."c)(0) & ".zip"
 
                                 Response.AddHeader("Content-Disposition", "attachment; filename=" & strZipFile)
 
-                                CylaTia.Utilities.WriteBufferAsZip(Response, strFile, stringMemoryStream)
+                                CylaTia.Utilities.WriteBufferAsZip(Response, strFile, abContents)
 
                             End If
                         Else
@@ -2057,7 +2057,7 @@ Public Class Request
         Dim MiddleTotalPages As Integer = 0 'Total pages for this list
         Dim oDataView As DataView
 
-        Dim oStates As New CylaTia.SMSAddress
+        Dim oSMSAddress As New CylaTia.SMSAddress
         Dim MiddleTopIndex As Integer = 0
 
         Try
@@ -2067,7 +2067,7 @@ Public Class Request
             'If MiddlePageNum variable not set, leave it at the default 1 value
         End Try
 
-        oDataView = oStates.GetFilteredListDataView(sPostoffice, Me.Request.Item("Scope"), strFilter)
+        oDataView = oSMSAddress.GetFilteredListDataView(sPostoffice, Me.Request.Item("Scope"), strFilter)
         oDataView.Sort = sSortField & " " & sSortOrder
         Session("SortOrder") = oDataView.Sort
 
@@ -3068,14 +3068,14 @@ Public Class Request
         Response.Write("</BASEELEMENT>")
     End Sub
 
-    Private Sub GetSetContactPhoto(ByVal occ As String)
+    Private Sub GetSetContactPhoto(ByVal sContactPhoto As String)
         Try
             'Could be an image
             Dim oContactPhoto() As Byte
             Dim oBitmap As System.Drawing.Bitmap
             Dim oStream As System.IO.MemoryStream
-            If occ.Length > 20 Then
-                oContactPhoto = System.Convert.FromBase64String(occ)
+            If sContactPhoto.Length > 20 Then
+                oContactPhoto = System.Convert.FromBase64String(sContactPhoto)
                 oStream = New System.IO.MemoryStream
                 oStream.Write(oContactPhoto, 0, oContactPhoto.Length)
                 oBitmap = New System.Drawing.Bitmap(oStream)
