@@ -183,13 +183,13 @@ Public Class HTMLGraph
     End Function
 
     Public Function SaveAsHTML(ByVal FileName As String) As Boolean
-        Dim strX As String
-        strX = GetGraphHTML()
+        Dim strHTML As String
+        strHTML = GetGraphHTML()
         Dim objWriter As IO.StreamWriter
 
         Try
             objWriter = New IO.StreamWriter(FileName)
-            objWriter.Write(strX)
+            objWriter.Write(strHTML)
             objWriter.Close()
             Return True
         Catch ex As Exception

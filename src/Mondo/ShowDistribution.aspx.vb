@@ -107,10 +107,10 @@ Public Class ShowDistribution
         Dim Results As New DataSet
         Dim table As New DataTable
         Dim AddressStatus As String = ""
-        Dim alResults As New Collections.Hashtable
-        Dim nResultCount As Integer
+        Dim htResults As New Collections.Hashtable
+        Dim nStatusCode As Integer
 
-        Dim iSummaryCount As Integer
+        Dim iTableIndex As Integer
         Dim sAddress As String
         Dim sGroup As String
 
@@ -151,40 +151,40 @@ Public Class ShowDistribution
                 sSummaryLines(0) = AddressStatus
                 sSummaryLines(1) = sGroup
 
-                If Not alResults.ContainsKey(sAddress) Then
-                    alResults.Add(sAddress, sSummaryLines)
+                If Not htResults.ContainsKey(sAddress) Then
+                    htResults.Add(sAddress, sSummaryLines)
                 Else
-                    alResults.Item(sAddress) = sSummaryLines
+                    htResults.Item(sAddress) = sSummaryLines
                 End If
             End If
         Next
 
-        iSummaryCount = 0
-        For Each sKey As String In alResults.Keys
+        iTableIndex = 0
+        For Each sKey As String In htResults.Keys
             Dim Summary() As String
-            Summary = alResults(sKey)
+            Summary = htResults(sKey)
             Dim sGroupName As String = Summary(1)
             Dim sStatusCode As String = Summary(0)
 
             Dim row(2) As String
 
-            nResultCount = CInt(sStatusCode)
+            nStatusCode = CInt(sStatusCode)
 
-            If nResultCount = SUCCESS Then
-                iSummaryCount = 1
+            If nStatusCode = SUCCESS Then
+                iTableIndex = 1
                 AddressStatus = uscToken.GetText("[ME_TXT-Success]")
-            ElseIf nResultCount = FAILED Then
-                iSummaryCount = 2
+            ElseIf nStatusCode = FAILED Then
+                iTableIndex = 2
                 AddressStatus = uscToken.GetText("[ME_TXT-RecipientFailed]")
-            ElseIf nResultCount = DNS Then
-                iSummaryCount = 3
+            ElseIf nStatusCode = DNS Then
+                iTableIndex = 3
                 AddressStatus = uscToken.GetText("[ME_TXT-DNSFailed]")
-            ElseIf nResultCount = NO_CONTACT Then
-                iSummaryCount = 4
+            ElseIf nStatusCode = NO_CONTACT Then
+                iTableIndex = 4
                 AddressStatus = uscToken.GetText("[ME_TXT-ServerNotContactable]")
             Else
                 AddressStatus = "?"
-                iSummaryCount = 5
+                iTableIndex = 5
             End If
 
 
@@ -192,7 +192,7 @@ Public Class ShowDistribution
             row(1) = AddressStatus
             row(2) = sGroupName
 
-            If SelectedTableIndex = 0 Or SelectedTableIndex = iSummaryCount Then
+            If SelectedTableIndex = 0 Or SelectedTableIndex = iTableIndex Then
                 ' Rows carry three values, so the Response column stays empty.
                 table.Rows.Add(row)
             End If
