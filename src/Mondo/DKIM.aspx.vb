@@ -60,9 +60,7 @@ Partial Class DKIM
         If CylaTia.Features.IsEnterpriseInstalled() And UCase(gSession_AUTH_RIGHTS) = "SYSADMIN" Then
             bCanEditDomains = True
         Else
-            Dim oFeatures As New CylaTia.Features
             bCanEditDomains = CylaTia.Features.CanEditDomains(gSession_ACCOUNT)
-            oFeatures = Nothing
         End If
 
         If RegistryAccess.GetRegistryLong("SOFTWARE\CylaTia\CylaTia\Connectors\SMTP", "Domain Keys Status", 0) <> 0 Then

@@ -79,8 +79,6 @@ Public Class DKIMNew
         Dim sSelectorName As String = txtSelectorName.Text
         Dim sKeySize As String = lstKeySize.SelectedValue
 
-        Dim myprocess As New Diagnostics.Process()
-
         sSafeSelectorName = GetSelectorKeyFilename(sSelectorName)
 
         Dim selectorKey As DKIMSelectorKey = New DKIMSelectorKey(sSafeSelectorName)

@@ -33,7 +33,6 @@ Public Partial Class DirectoryList
     Private Sub DirectoryList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim bCanEditDomains As Boolean
-        Dim oFeatures As CylaTia.Features
 
         If Len(Session("AUTH_ACCOUNT")) <= 0 Then
             Server.Transfer("Timeout.aspx")
@@ -61,8 +60,6 @@ Public Partial Class DirectoryList
         sReconnectPage = sWebPath & "Reconnect.aspx"
         sTimeOutPagePath = sWebPath & "Timeout.aspx"
         sLogOffPagePath = sWebPath & "LogOff.aspx"
-
-        oFeatures = New CylaTia.Features
 
         bCanEditDomains = False
 

@@ -21,13 +21,10 @@ Partial Public Class Distributions
 
         g_postoffice = Session("AUTH_ACCOUNT")
 
-        Dim oList As New CylaTia.Administration.List
         Dim oReg As New RegistryAccess
         g_campaignDir = oReg.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Mail Root") & "\" & g_postoffice & "\STATSROOT\Campaigns\"
 
-        Dim oRegA As New RegistryAccess
         gSession_LANG = Session("lang")
-        Dim sTokenFile As String = oRegA.GetRegistryString("SOFTWARE\CylaTia\CylaTia", "Application Directory") & "\WebAdmin-Mondo.net-tokens-" & gSession_LANG & ".map"
 
         litInstructions.Text = uscToken.GetText("[ME_TXT-DistributionListInstructions]") & "<BR>"
 

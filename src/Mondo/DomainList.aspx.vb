@@ -40,10 +40,8 @@ Public Class DomainList
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim oRegistry As RegistryAccess
         Dim CurrentWebPath As WebPath
         Dim sFormsWebPath As String
-        Dim oFeatures As Features
 
         ' Server.Transfer ends the current request, so nothing below runs without a logged-in
         ' account.
@@ -63,7 +61,6 @@ Public Class DomainList
         gSession_AUTH_RIGHTS = Session("AUTH_RIGHTS")
         gSession_LANG = Session("lang")
 
-        oRegistry = New RegistryAccess()
         CurrentWebPath = New WebPath()
         sFormsWebPath = CurrentWebPath.GetFormsWebPath(Request)
 
@@ -77,9 +74,7 @@ Public Class DomainList
         If Features.IsEnterpriseInstalled() And UCase(gSession_AUTH_RIGHTS) = "SYSADMIN" Then
             bCanEditDomains = True
         Else
-            oFeatures = New Features()
             bCanEditDomains = Features.CanEditDomains(gSession_ACCOUNT)
-            oFeatures = Nothing
         End If
 
         ' Button text and action are set only on first load, not on postbacks.

@@ -32,9 +32,6 @@ Public Class Request
     End Enum
 
     Public Sub WriteStatusResponse(ByVal iStatus As RequestResult, ByVal sMethod As String, Optional ByVal sErrorDescription As String = "")
-        If iStatus <> RequestResult.Success Then
-        End If
-
         Response.Write("<BASEELEMENT SCHEMA=""RESULT"" METHOD=""" & Me.Request.Item("Cmd") & """>" & vbNewLine)
         If Not String.IsNullOrEmpty(sErrorDescription) Then
             Response.Write("<ERROR_DESCRIPTION><![CDATA[" & sErrorDescription & "]]></ERROR_DESCRIPTION>" & vbNewLine)
@@ -77,7 +74,6 @@ Public Class Request
     Private gSelectedMailbox As String
     Private RelativeFolderPath As String = "\Inbox"
     Private MiddlePageNum As Integer = 1
-    Dim oFeatures As CylaTia.Features
 
     Dim oLanguageTokens As CylaTia.Localization.LanguageTokens
 
@@ -928,9 +924,6 @@ Public Class Request
 
                             Dim sRedirectAddress As String
                             sRedirectAddress = Me.Request.Item("RedirectAddress")
-                            If String.IsNullOrEmpty(sRedirectAddress) Then
-                                sRedirectAddress = sRedirectAddress
-                            End If
 
                             Dim bAddToPublicDirectory As Boolean = False
                             Try
@@ -1618,7 +1611,6 @@ Public Class Request
                     Dim sAccountId = Me.Request.Item("ID")
 
                     If Not String.IsNullOrEmpty(sAccountId) Then
-                        Dim oContact As New Directory
                         Dim lReturn As Long = CylaTia.StoreLibrary.DirectoryEntry_Clear()
                         lReturn = CylaTia.StoreLibrary.Directory_ClearFilter()
                         lReturn = CylaTia.StoreLibrary.Directory_SetFilterProperty("POSTOFFICE", gSelectedPostoffice)
@@ -1670,7 +1662,6 @@ Public Class Request
                     Dim sOptions As String = Me.Request.Item("Options")
                     Dim sAccountId = Me.Request.Item("ID")
                     If sOptions.Contains("PHOTO") Then
-                        Dim oContact As New Directory
                         Dim lReturn As Long = CylaTia.StoreLibrary.DirectoryEntry_Clear()
                         lReturn = CylaTia.StoreLibrary.Directory_ClearFilter()
                         lReturn = CylaTia.StoreLibrary.Directory_SetFilterProperty("POSTOFFICE", gSelectedPostoffice)
@@ -2087,9 +2078,7 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             bCanEdit = CylaTia.Features.CanEditMailboxes(Session("AUTH_ACCOUNT"))
-            oFeatures = Nothing
         End If
 
         If MiddlePageNum > 1 Then
@@ -2311,9 +2300,7 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             bCanEdit = CylaTia.Features.CanEditMailboxes(Session("AUTH_ACCOUNT"))
-            oFeatures = Nothing
         End If
 
         If MiddlePageNum > 1 Then
@@ -2476,13 +2463,11 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             Try
                 bCanEdit = CylaTia.Features.CanEditCampaigns(Session("AUTH_ACCOUNT"))
             Catch ex As Exception
             End Try
 
-            oFeatures = Nothing
         End If
 
         Dim oLicensing As CylaTia.Licensing = New CylaTia.Licensing
@@ -2671,11 +2656,9 @@ Public Class Request
             bCanEdit = True
             bCanAdd = True
         Else
-            oFeatures = New CylaTia.Features
             lMaxListCount = CylaTia.Features.MaxLists(gSession_Postoffice)
             bCanEdit = CylaTia.Features.CanEditLists(gSession_Postoffice)
             bCanAdd = CylaTia.Features.CanAddList(gSession_Postoffice)
-            oFeatures = Nothing
         End If
 
         If MiddlePageNum > 1 Then
@@ -2865,7 +2848,6 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             bCanEdit = CylaTia.Features.CanEditDirectoryEntries(gSession_Postoffice)
         End If
 
@@ -2959,9 +2941,7 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             bCanEdit = CylaTia.Features.CanEditDomains(gSession_Postoffice)
-            oFeatures = Nothing
         End If
 
         If MiddlePageNum > 1 Then
@@ -3157,9 +3137,7 @@ Public Class Request
         If CylaTia.Features.IsEnterpriseInstalled() And CylaTia.Features.UserIsSYSADMIN(Session) Then
             bCanEdit = True
         Else
-            oFeatures = New CylaTia.Features
             bCanEdit = CylaTia.Features.CanEditDomains(gSession_Postoffice)
-            oFeatures = Nothing
         End If
 
         If MiddlePageNum > 1 Then

@@ -47,11 +47,8 @@ Partial Public Class SMS
 
 		'Did not define this set conditions. 
 
-		Dim aFeatures As New CylaTia.Features
-
 		bCanEditSMSAddress = True
 		bCanAddSMSAddress = True
-		aFeatures = Nothing
 
 		If bCanAddSMSAddress Then
 

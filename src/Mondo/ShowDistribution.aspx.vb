@@ -121,7 +121,6 @@ Public Class ShowDistribution
 
         Dim listmember As New CylaTia.Administration.ListMember
         listmember.AccountName = g_postoffice
-        listmember.AccountName = g_postoffice
         listmember.ListName = g_campaign
         listmember.ListMemberType = -1
         listmember.Status = -1

@@ -184,7 +184,6 @@ Namespace Mondo
         Dim moSysOption As SystemOption
 
         moSysOption = New SystemOption
-        moSysOption = New SystemOption
         moSysOption.Scope = SystemOption.Options_Scope.Postoffice
         moSysOption.Query = gSession_ACCOUNT
         moSysOption.ValueName = "WebAdmin-DirectoryProvisioningMode"
