@@ -9,8 +9,7 @@ Partial Public Class SyncServiceSettings
 	Public Function GetTranslation(ByVal sToken As String) As String
 		' CType throws InvalidCastException unless the page's master is Views.Dialog, which
 		' supplies the translations.
-		Dim Master As CylaTia.Clients.WebAdmin.Views.Dialog = CType(Me.Master, CylaTia.Clients.WebAdmin.Views.Dialog)
-		Return Master.GetTranslation(sToken)
+		Return CType(Me.Master, CylaTia.Clients.WebAdmin.Views.Dialog).GetTranslation(sToken)
 	End Function
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

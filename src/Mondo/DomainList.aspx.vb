@@ -65,9 +65,9 @@ Public Class DomainList
         sFormsWebPath = CurrentWebPath.GetFormsWebPath(Request)
 
         sSkinPath = Session("skin")
-        sReconnectPage = sFormsWebPath & ("Reconnect.aspx")
-        sTimeOutPagePath = sFormsWebPath & ("Timeout.aspx")
-        sLogOffPagePath = sFormsWebPath & ("LogOff.aspx")
+        sReconnectPage = sFormsWebPath & "Reconnect.aspx"
+        sTimeOutPagePath = sFormsWebPath & "Timeout.aspx"
+        sLogOffPagePath = sFormsWebPath & "LogOff.aspx"
 
         ' Enterprise sysadmins can always edit domains; anyone else is checked per account. The
         ' rights comparison ignores case.

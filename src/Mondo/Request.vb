@@ -2998,7 +2998,7 @@ Public Class Request
                 ID = oDataView(iCount).Row("DomainName")
                 Response.Write("<ELEMENT ID=""" & ID & """>" & vbNewLine)
 
-                Dim hKey = CType(0, IntPtr)
+                Dim hKey = IntPtr.Zero
                 Dim sDkimSelector = ""
                 Dim sEnabledValue = ""
                 Dim lResult As Long = 0

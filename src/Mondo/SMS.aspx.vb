@@ -31,7 +31,7 @@ Partial Public Class SMS
 
 		If Not Page.IsPostBack Then
 			btnAdd.Text = uscToken.GetText("[ME_TXT-AddNew]")
-			btnAdd.Title = (btnAdd.Text)
+			btnAdd.Title = btnAdd.Text
 		End If
 
 		gSession_ACCOUNT = Session("AUTH_ACCOUNT")

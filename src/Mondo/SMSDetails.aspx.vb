@@ -21,7 +21,7 @@ Partial Public Class SMSDetails
 	''' Characters rejected in the local part; '@' is among them because the domain is always
 	''' appended from the drop-down.
 	''' </summary>
-	Private Const NAME_BAD_CHARS = ("@<>*?&#[]'=""% ")
+	Private Const NAME_BAD_CHARS = "@<>*?&#[]'=""% "
 
 
 	Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -147,7 +147,7 @@ Partial Public Class SMSDetails
 		Dim Result As Boolean
 
 		Result = True
-		litMessage.Text = ("")
+		litMessage.Text = ""
 
 		If txtAddress.Text.Length = 0 Then
 
@@ -195,20 +195,20 @@ Partial Public Class SMSDetails
 		' list.
 		If Len(sName) <= 0 Or Len(sName) > 200 Then
 
-			Return (False)
+			Return False
 		End If
 
 		For i = 1 To Len(sName)
 
 			If InStr(1, NAME_BAD_CHARS, Mid(sName, i, 1)) Then
 
-				Return (False)
+				Return False
 
 			End If
 
 		Next
 
-		Return (True)
+		Return True
 
 	End Function
 
