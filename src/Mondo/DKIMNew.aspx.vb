@@ -85,19 +85,19 @@ Public Class DKIMNew
 
 
         If txtSelectorName.Text.Length = 0 Then
-            Response.Write("<script>alert(" & Chr(34) & "Please enter a name for the selector" & Chr(34) & ")</script>")
+            Response.Write("<script>alert(" & ControlChars.Quote & "Please enter a name for the selector" & ControlChars.Quote & ")</script>")
             Exit Sub
         End If
 
         ' Assert that there are no characters in the selector name, which
         ' are not allowed in a file name.
         If txtSelectorName.Text.IndexOfAny(Path.GetInvalidFileNameChars) > -1 Then
-            Response.Write("<script>alert(" & Chr(34) & "The selector name must be a valid filename. Please remove any invalid characters." & Chr(34) & ")</script>")
+            Response.Write("<script>alert(" & ControlChars.Quote & "The selector name must be a valid filename. Please remove any invalid characters." & ControlChars.Quote & ")</script>")
             Exit Sub
         End If
 
         If txtSelectorName.Text.IndexOf(";") > -1 Then
-            Response.Write("<script>alert(" & Chr(34) & "The selector name can't contain "";"". Please remove all semi-colons." & Chr(34) & ")</script>")
+            Response.Write("<script>alert(" & ControlChars.Quote & "The selector name can't contain "";"". Please remove all semi-colons." & ControlChars.Quote & ")</script>")
             Exit Sub
         End If
 
@@ -105,7 +105,7 @@ Public Class DKIMNew
         ' In Visual Basic, comparing a String to Nothing with "=" is also true for an empty
         ' string, so a blank selection is caught here.
         If sKeySize = Nothing Then
-            Response.Write("<script>alert(" & Chr(34) & "Please choose a key size" & Chr(34) & ")</script>")
+            Response.Write("<script>alert(" & ControlChars.Quote & "Please choose a key size" & ControlChars.Quote & ")</script>")
             Exit Sub
         End If
 
@@ -120,7 +120,7 @@ Public Class DKIMNew
         ' Attempt to open the options file.
         lRetVal = ValueTable.ValueTable_OpenConfigFile("\DKIM-" & sDomain & ".SYS", hValueTable)
         If lRetVal <> 1 Then
-            Response.Write("<script>alert(" & Chr(34) & "Error opening option value table." & Chr(34) & ")</script>")
+            Response.Write("<script>alert(" & ControlChars.Quote & "Error opening option value table." & ControlChars.Quote & ")</script>")
             Exit Sub
         Else
 
@@ -128,7 +128,7 @@ Public Class DKIMNew
             ' file is not left open.
             lRetVal = ValueTable.ValueTable_SetRowByPropValue("SelectorName", txtSelectorName.Text, hValueTable)
             If lRetVal = 1 Then
-                Response.Write("<script>alert(" & Chr(34) & "That selector already exists: please choose a different name." & Chr(34) & ")</script>")
+                Response.Write("<script>alert(" & ControlChars.Quote & "That selector already exists: please choose a different name." & ControlChars.Quote & ")</script>")
                 ValueTable.ValueTable_Close(hValueTable)
                 Exit Sub
             End If
@@ -146,7 +146,7 @@ Public Class DKIMNew
                 ' On success the dialog window closes itself.
                 Response.Write("<script>self.close()</script>")
             Else
-                Response.Write("<script>alert(" & Chr(34) & "Error running openssl.exe." & Chr(34) & ")</script>")
+                Response.Write("<script>alert(" & ControlChars.Quote & "Error running openssl.exe." & ControlChars.Quote & ")</script>")
 
             End If
 

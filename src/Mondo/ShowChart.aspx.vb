@@ -57,11 +57,11 @@ Public Class ShowChart
         ' Lines are split on carriage return only, so a following line feed stays at the start of
         ' the first field. Only fields 2 (address) and 3 (status) are read, so that stray
         ' character is never used.
-        For Each sResponseLine As String In sResponse.Split(Chr(13))
+        For Each sResponseLine As String In sResponse.Split(ControlChars.Cr)
             Dim sSummaryLines(1) As String
-            If sResponseLine.Split(Chr(9)).Length > 3 Then
-                sSummaryLines(0) = sResponseLine.Split(Chr(9))(2)
-                sSummaryLines(1) = sResponseLine.Split(Chr(9))(3)
+            If sResponseLine.Split(ControlChars.Tab).Length > 3 Then
+                sSummaryLines(0) = sResponseLine.Split(ControlChars.Tab)(2)
+                sSummaryLines(1) = sResponseLine.Split(ControlChars.Tab)(3)
                 ' A later line for the same address replaces the earlier one. The status must be
                 ' removed first, while IndexOf still finds the address, so the two lists stay
                 ' parallel.

@@ -125,13 +125,13 @@ Public Class ShowDistribution
         listmember.ListMemberType = -1
         listmember.Status = -1
 
-        For Each sSummaryLine As String In TabData.Split(Chr(13))
+        For Each sSummaryLine As String In TabData.Split(ControlChars.Cr)
             Dim sSummaryLines(1) As String
 
-            If sSummaryLine.Split(Chr(9)).Length > 3 Then
+            If sSummaryLine.Split(ControlChars.Tab).Length > 3 Then
 
-                sAddress = sSummaryLine.Split(Chr(9))(2)
-                AddressStatus = sSummaryLine.Split(Chr(9))(3)
+                sAddress = sSummaryLine.Split(ControlChars.Tab)(2)
+                AddressStatus = sSummaryLine.Split(ControlChars.Tab)(3)
                 listmember.ListMemberType = -1
                 listmember.Status = -1
                 listmember.Address = sAddress
