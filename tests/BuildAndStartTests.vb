@@ -1,6 +1,6 @@
 Imports System.Drawing
 
-''' <summary>Family A: the site builds, starts and draws QR codes; Request.aspx refuses a session that is not logged in.</summary>
+''' <summary>The site builds, starts and draws QR codes; Request.aspx refuses a session that is not logged in.</summary>
 <Collection("Site")>
 Public Class BuildAndStartTests
     Private ReadOnly oSite As SiteFixture

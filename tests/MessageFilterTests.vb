@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-''' <summary>Family G: the filter list page and the filter, action, rule and script commands.</summary>
+''' <summary>The filter list page and the filter, action, rule and script commands.</summary>
 <Collection("Site")>
 Public Class MessageFilterTests
     Private ReadOnly oSite As SiteFixture
@@ -40,8 +40,8 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub FilterSettingsListsThePostofficesFilters()
-        AddFilter("FamilyG-Page", "Junk </script>")
-        Dim sPage As String = oClient.Get("FilterSettings.aspx?PostOffice=FamilyG-Page&Mailbox=&ME_VALIDATIONTOKEN=" & oClient.Token)
+        AddFilter("Filter-Page", "Junk </script>")
+        Dim sPage As String = oClient.Get("FilterSettings.aspx?PostOffice=Filter-Page&Mailbox=&ME_VALIDATIONTOKEN=" & oClient.Token)
         Assert.Contains("""Description"":""Junk \u003c/script\u003e""", sPage)
         Assert.Contains("""handler"":""doAction_MoveFilterUp""", sPage)
         Assert.Contains("""StateValidation"":""GetAvailableActions""", sPage)
@@ -54,14 +54,14 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub AddFilterWithABlankNameIsRefused()
-        Dim sAnswer As String = oClient.Command("ADD-FILTER", "Postoffice", "FamilyG-Blank", "FilterName", "")
+        Dim sAnswer As String = oClient.Command("ADD-FILTER", "Postoffice", "Filter-Blank", "FilterName", "")
         Assert.Contains("Filter name cannot be blank", sAnswer)
-        Assert.Empty(Rows("FamilyG-Blank"))
+        Assert.Empty(Rows("Filter-Blank"))
     End Sub
 
     <Fact>
     Public Sub FilterChangesShowInTheNextList()
-        Dim sPo As String = "FamilyG-List"
+        Dim sPo As String = "Filter-List"
         Dim sFirst As String = AddFilter(sPo, "First")("FilterEntryID")
         Dim sSecond As String = AddFilter(sPo, "Second")("FilterEntryID")
         AddFilter(sPo, "Third")
@@ -79,14 +79,14 @@ Public Class MessageFilterTests
     <InlineData("DELETE-FILTER")>
     <InlineData("SET-FILTER-POS")>
     Public Sub UnknownFilterFails(ByVal sCommand As String)
-        AddFilter("FamilyG-Unknown", "Kept")
-        Assert.Equal("1", SiteClient.ReturnValue(oClient.Command(sCommand, "Postoffice", "FamilyG-Unknown", "FilterEntryID", "nosuchfilter", "FilterName", "X", "Pos", "0")))
-        Assert.Equal("Kept", Rows("FamilyG-Unknown").Last()("Description").ToString())
+        AddFilter("Filter-Unknown", "Kept")
+        Assert.Equal("1", SiteClient.ReturnValue(oClient.Command(sCommand, "Postoffice", "Filter-Unknown", "FilterEntryID", "nosuchfilter", "FilterName", "X", "Pos", "0")))
+        Assert.Equal("Kept", Rows("Filter-Unknown").Last()("Description").ToString())
     End Sub
 
     <Fact>
     Public Sub FilterActionsAreAddedEditedMovedAndDeleted()
-        Dim sPo As String = "FamilyG-Tasks"
+        Dim sPo As String = "Filter-Tasks"
         Dim sActionId As String = AddFilter(sPo, "Tasks")("ActionId")
         Dim asQuery() As String = {"Postoffice", sPo, "ActionId", sActionId}
         For Each sTask As String In New String() {"A", "B", "C"}
@@ -108,7 +108,7 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub FilterRulesAreAddedAndEdited()
-        Dim sPo As String = "FamilyG-Rules"
+        Dim sPo As String = "Filter-Rules"
         Dim sCriteriaId As String = AddFilter(sPo, "Rules")("CriteriaId")
         Assert.Equal("0", PostCommand("EDIT-FILTER-RULE", {"Postoffice", sPo, "CriteriaId", sCriteriaId, "RuleId", ""}, "Field", "Subject", "Value", "sale"))
         Dim oTable As New DataTable()
@@ -121,7 +121,7 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub FilterScriptIsStoredAndSwitchedOn()
-        Dim sPo As String = "FamilyG-Script"
+        Dim sPo As String = "Filter-Script"
         Dim sCriteriaId As String = AddFilter(sPo, "Scripted")("CriteriaId")
         PostCommand("SAVE-FILTER-SCRIPT", {"Postoffice", sPo, "CriteriaId", sCriteriaId}, "filterCriteriaScript", "return true")
         Assert.Equal("return true", File.ReadAllText(Path.Combine(oSite.DataFolder, "Config", "Filters", sPo, sCriteriaId & ".txt")))
@@ -133,7 +133,7 @@ Public Class MessageFilterTests
 
     <Fact>
     Public Sub AdminWhoIsNotSysadminChangesNoScriptOrRule()
-        Dim sPo As String = "FamilyG-Admin"
+        Dim sPo As String = "Filter-Admin"
         Dim sCriteriaId As String = AddFilter(sPo, "Guarded")("CriteriaId")
         Assert.Equal("0", PostCommand("EDIT-FILTER-RULE", {"Postoffice", sPo, "CriteriaId", sCriteriaId, "RuleId", ""}, "Field", "Subject"))
         oSite.AddLogin("CylaTia", "gadmin", "gpass", "ADMIN")

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Family E: the SMS list page, Request LIST-SMS and the SMS details dialog, in the postoffices FamE and FamEView.</summary>
+''' <summary>The SMS list page, Request LIST-SMS and the SMS details dialog, in the postoffices Sms and SmsView.</summary>
 <Collection("Site")>
 Public Class SMSTests
     Private ReadOnly oSite As SiteFixture
@@ -12,14 +12,14 @@ Public Class SMSTests
         Me.oSite = oSite
         If bSeeded Then Return
         bSeeded = True
-        oSite.AddLogin("FamE", "ADMINE", "e-secret", "ADMIN")
-        oSite.AddLogin("FamEView", "ADMINE", "e-secret", "ADMIN")
-        oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "FamEView", "WebAdmin-CanEditMailboxes", "0"})
+        oSite.AddLogin("Sms", "ADMINE", "e-secret", "ADMIN")
+        oSite.AddLogin("SmsView", "ADMINE", "e-secret", "ADMIN")
+        oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "SmsView", "WebAdmin-CanEditMailboxes", "0"})
         oSite.AddRows("Domains", {"DomainID", "AccountName", "DomainName", "Status", "RedirectionStatus", "RedirectionHosts"},
-                      {"E1", "FamE", "fame-one.test", "1", "0", ""}, {"E2", "FamE", "fame-two.test", "1", "0", ""}, {"E3", "FamEView", "fame-view.test", "1", "0", ""})
+                      {"E1", "Sms", "sms-one.test", "1", "0", ""}, {"E2", "Sms", "sms-two.test", "1", "0", ""}, {"E3", "SmsView", "sms-view.test", "1", "0", ""})
     End Sub
 
-    Private Function NewSession(Optional ByVal sPostoffice As String = "FamE") As SiteClient
+    Private Function NewSession(Optional ByVal sPostoffice As String = "Sms") As SiteClient
         Dim oClient As SiteClient = oSite.NewClient()
         Assert.Contains("""AuthenticationResult"":1", oClient.Login("ADMINE@" & sPostoffice, "e-secret"))
         Return oClient
@@ -60,40 +60,40 @@ Public Class SMSTests
     Public Sub AddMapsTheAddressAndRefusesItTwice()
         Dim oClient As SiteClient = NewSession()
         Dim sForm As String = oClient.Get(DetailsUrl(oClient, "DialogCmd=Add"))
-        Assert.Contains("<option value=""fame-one.test"">fame-one.test</option>", sForm)
-        Assert.DoesNotContain("fame-view.test", sForm)
-        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Add", "added", "fame-two.test", "5550001"))
-        Assert.Contains("added@fame-two.test:5550001", ListIds(oClient, "Filter", "added"))
-        Dim sAgain As String = Submit(oClient, "DialogCmd=Add", "ADDED", "fame-two.test", "5550002")
+        Assert.Contains("<option value=""sms-one.test"">sms-one.test</option>", sForm)
+        Assert.DoesNotContain("sms-view.test", sForm)
+        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Add", "added", "sms-two.test", "5550001"))
+        Assert.Contains("added@sms-two.test:5550001", ListIds(oClient, "Filter", "added"))
+        Dim sAgain As String = Submit(oClient, "DialogCmd=Add", "ADDED", "sms-two.test", "5550002")
         Assert.Contains("<B>This address already exists</B>", sAgain)
-        Assert.Equal({"added@fame-two.test:5550001"}, ListIds(oClient, "Filter", "added"))
+        Assert.Equal({"added@sms-two.test:5550001"}, ListIds(oClient, "Filter", "added"))
     End Sub
 
     <Fact>
     Public Sub EditLoadsTheMappingAndSavesTheNewNumber()
-        oSite.AddRows("SMSAddresses", asMapColumns, {"FamE", "edited@fame-one.test", "111", "edited@fame-one.test", "111"})
+        oSite.AddRows("SMSAddresses", asMapColumns, {"Sms", "edited@sms-one.test", "111", "edited@sms-one.test", "111"})
         Dim oClient As SiteClient = NewSession()
-        Dim sForm As String = oClient.Get(DetailsUrl(oClient, "DialogCmd=Edit&ID=edited%40fame-one.test%3A111"))
+        Dim sForm As String = oClient.Get(DetailsUrl(oClient, "DialogCmd=Edit&ID=edited%40sms-one.test%3A111"))
         Assert.Contains("value=""edited"" name=""txtAddress""", sForm)
-        Assert.Contains("<option selected=""selected"" value=""fame-one.test"">", sForm)
+        Assert.Contains("<option selected=""selected"" value=""sms-one.test"">", sForm)
         Assert.Contains("value=""111"" name=""txtNumber""", sForm)
-        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Edit&ID=edited%40fame-one.test%3A111", "edited", "fame-one.test", "222"))
-        Assert.Equal({"edited@fame-one.test:222"}, ListIds(oClient, "Filter", "edited"))
+        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Edit&ID=edited%40sms-one.test%3A111", "edited", "sms-one.test", "222"))
+        Assert.Equal({"edited@sms-one.test:222"}, ListIds(oClient, "Filter", "edited"))
     End Sub
 
     <Fact>
     Public Sub DeleteRemovesTheMapping()
-        oSite.AddRows("SMSAddresses", asMapColumns, {"FamE", "deleted@fame-two.test", "333", "deleted@fame-two.test", "333"})
+        oSite.AddRows("SMSAddresses", asMapColumns, {"Sms", "deleted@sms-two.test", "333", "deleted@sms-two.test", "333"})
         Dim oClient As SiteClient = NewSession()
-        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Delete&ID=deleted%40fame-two.test%3A333", "deleted", "fame-two.test", "333"))
+        Assert.Contains(CLOSES, Submit(oClient, "DialogCmd=Delete&ID=deleted%40sms-two.test%3A333", "deleted", "sms-two.test", "333"))
         Assert.Empty(ListIds(oClient, "Filter", "deleted"))
     End Sub
 
     <Fact>
     Public Sub ViewShowsTheMappingWithCloseOnly()
-        oSite.AddRows("SMSAddresses", asMapColumns, {"FamE", "viewed@fame-two.test", "444", "viewed@fame-two.test", "444"})
+        oSite.AddRows("SMSAddresses", asMapColumns, {"Sms", "viewed@sms-two.test", "444", "viewed@sms-two.test", "444"})
         Dim oClient As SiteClient = NewSession()
-        Dim sForm As String = oClient.Get(DetailsUrl(oClient, "DialogCmd=View&ID=viewed%40fame-two.test%3A444"))
+        Dim sForm As String = oClient.Get(DetailsUrl(oClient, "DialogCmd=View&ID=viewed%40sms-two.test%3A444"))
         Assert.Contains("value=""viewed"" name=""txtAddress""", sForm)
         Assert.Contains("value=""444"" name=""txtNumber""", sForm)
         Assert.Contains("value=""Close""", sForm)
@@ -110,7 +110,7 @@ Public Class SMSTests
     <InlineData("", "x", True, True)>
     Public Sub BadInputAnswersItsMessages(ByVal sAddress As String, ByVal sNumber As String, ByVal bBadAddress As Boolean, ByVal bBadNumber As Boolean)
         Dim oClient As SiteClient = NewSession()
-        Dim sAnswer As String = Submit(oClient, "DialogCmd=Add", sAddress, "fame-one.test", sNumber)
+        Dim sAnswer As String = Submit(oClient, "DialogCmd=Add", sAddress, "sms-one.test", sNumber)
         Assert.Equal(bBadAddress, sAnswer.Contains("<B>You must enter a valid address</B><BR>"))
         Assert.Equal(bBadNumber, sAnswer.Contains("<B>You must enter a valid number</B><BR>"))
         Assert.DoesNotContain(CLOSES, sAnswer)
@@ -133,20 +133,20 @@ Public Class SMSTests
     Public Sub ListFiltersScopesSortsAndPages(ByVal sPairs As String, ByVal sTotal As String, ByVal sFirstAndLast As String)
         If Not bPagesAdded Then
             For i As Integer = 0 To 11
-                oSite.AddRows("SMSAddresses", asMapColumns, {"FamE", "page" & i.ToString("00") & "@fame-one.test", CStr(7000 + i), "", ""})
+                oSite.AddRows("SMSAddresses", asMapColumns, {"Sms", "page" & i.ToString("00") & "@sms-one.test", CStr(7000 + i), "", ""})
             Next
             bPagesAdded = True
         End If
         Dim sList As String = NewSession().Command("LIST-SMS", sPairs.Split("|"c))
         Assert.Contains("TOTAL_ITEMS=""" & sTotal & """", sList)
-        Dim asIds() As String = PageIds(sList.Replace("@fame-one.test", ""))
+        Dim asIds() As String = PageIds(sList.Replace("@sms-one.test", ""))
         Assert.Equal(sFirstAndLast, If(asIds.Length = 0, "", asIds.First() & "," & asIds.Last()))
         Assert.True(asIds.Length <= 10)
     End Sub
 
     <Theory>
-    <InlineData("FamE", "ALERT")>
-    <InlineData("FamEView", "VIEW")>
+    <InlineData("Sms", "ALERT")>
+    <InlineData("SmsView", "VIEW")>
     Public Sub ListRowsOfferAlertsOrViewByRights(ByVal sPostoffice As String, ByVal sAction As String)
         oSite.AddRows("SMSAddresses", asMapColumns, {sPostoffice, "rights@" & sPostoffice & ".test", "888", "", ""})
         Dim sList As String = NewSession(sPostoffice).Command("LIST-SMS", "Filter", "rights")

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Family H: the service settings dialogs, the SMTP and POP access lists, the web server's site headers and the postoffice footers.</summary>
+''' <summary>The service settings dialogs, the SMTP and POP access lists, the web server's site headers and the postoffice footers.</summary>
 <Collection("Site")>
 Public Class ServiceSettingsTests
     Private ReadOnly oSite As SiteFixture

@@ -1,32 +1,32 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Family D: domains, DKIM, the directory and contact photos, groups and mailing lists.</summary>
+''' <summary>Domains, DKIM, the directory and contact photos, groups and mailing lists.</summary>
 <Collection("Site")>
-Public Class FamilyDTests
+Public Class DomainsAndDirectoryTests
     Private ReadOnly oSite As SiteFixture
     Private Shared ReadOnly oSeeded As New HashSet(Of String)
     Private Const PNG As String = "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAIAAACQd1PeAAAADElEQVR4nGP4z8AAAAMBAQDJ/pLvAAAAAElFTkSuQmCC"
 
-    ''' <summary>Postoffice FamD (admin boss, no edit rights) and FamDX (admin boss, groups and lists not shown), with their data.</summary>
+    ''' <summary>Postoffice Dom (admin boss, no edit rights) and DomX (admin boss, groups and lists not shown), with their data.</summary>
     Public Sub New(ByVal oSite As SiteFixture)
         Me.oSite = oSite
         SyncLock oSeeded
             If Not oSeeded.Add(oSite.DataFolder) Then Return
             Dim asGroup() As String = {"AccountName", "GroupName", "GroupStatus", "RecipientAddress"}
             Dim asList() As String = {"AccountName", "ListName", "Description", "ListStatus", "ListType", "Password", "SubScriptionMode"}
-            oSite.AddLogin("FamD", "boss", "pw", "ADMIN")
-            oSite.AddLogin("FamDX", "boss", "pw", "ADMIN")
-            oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "FamD", "WebAdmin-CanEditDomains", "0"}, {"1", "FamD", "WebAdmin-CanEditDirectoryEntries", "0"},
-                          {"1", "FamD", "WebAdmin-CanEditLists", "0"}, {"1", "FamDX", "WebAdmin-Feature-groups", "0"}, {"1", "FamDX", "WebAdmin-Feature-lists", "0"})
-            oSite.AddRows("Domains", {"DomainID", "AccountName", "DomainName", "Status", "RedirectionStatus", "RedirectionHosts"}, {"famd1", "FamD", "famd-b.example", "1", "0", ""}, {"famd2", "FamD", "famd-a.example", "0", "1", "relay.example"})
-            oSite.AddRows("Directory", {"DirectoryEntryID", "Postoffice", "DisplayName", "ResolveAddress", "Photo"}, {"famd-e1", "FamD", "=?UTF-8?B?SsO2cmc=?=", "jorg@famd-a.example", ""}, {"famd-e2", "FamD", "Boss", "boss@famd-a.example", ""})
-            oSite.AddRows("Groups", asGroup, {"FamD", "other", "1", ""})
-            oSite.AddRows("Lists", asList, {"FamD", "other", "", "1", "0", "", "0"})
+            oSite.AddLogin("Dom", "boss", "pw", "ADMIN")
+            oSite.AddLogin("DomX", "boss", "pw", "ADMIN")
+            oSite.AddRows("Options", {"Scope", "Query", "ValueName", "Value"}, {"1", "Dom", "WebAdmin-CanEditDomains", "0"}, {"1", "Dom", "WebAdmin-CanEditDirectoryEntries", "0"},
+                          {"1", "Dom", "WebAdmin-CanEditLists", "0"}, {"1", "DomX", "WebAdmin-Feature-groups", "0"}, {"1", "DomX", "WebAdmin-Feature-lists", "0"})
+            oSite.AddRows("Domains", {"DomainID", "AccountName", "DomainName", "Status", "RedirectionStatus", "RedirectionHosts"}, {"dom1", "Dom", "dom-b.example", "1", "0", ""}, {"dom2", "Dom", "dom-a.example", "0", "1", "relay.example"})
+            oSite.AddRows("Directory", {"DirectoryEntryID", "Postoffice", "DisplayName", "ResolveAddress", "Photo"}, {"dom-e1", "Dom", "=?UTF-8?B?SsO2cmc=?=", "jorg@dom-a.example", ""}, {"dom-e2", "Dom", "Boss", "boss@dom-a.example", ""})
+            oSite.AddRows("Groups", asGroup, {"Dom", "other", "1", ""})
+            oSite.AddRows("Lists", asList, {"Dom", "other", "", "1", "0", "", "0"})
             For i As Integer = 1 To 5
-                oSite.AddRows("Groups", asGroup, {"FamD", "grp" & i, "1", ""})
-                oSite.AddRows("Lists", asList, {"FamD", "grp" & i, "", "1", CStr(i Mod 2), "", "0"})
+                oSite.AddRows("Groups", asGroup, {"Dom", "grp" & i, "1", ""})
+                oSite.AddRows("Lists", asList, {"Dom", "grp" & i, "", "1", CStr(i Mod 2), "", "0"})
             Next
-            File.WriteAllText(Path.Combine(oSite.DataFolder, "Config", "DKIM-famd-a.example.SYS"), "TYPE=Options" & vbLf & "SIGN=1" & vbLf & "ACTIVESELECTOR=mail" & vbLf & vbLf & "TYPE=Selector" & vbLf & "SELECTORNAME=taken" & vbLf)
+            File.WriteAllText(Path.Combine(oSite.DataFolder, "Config", "DKIM-dom-a.example.SYS"), "TYPE=Options" & vbLf & "SIGN=1" & vbLf & "ACTIVESELECTOR=mail" & vbLf & vbLf & "TYPE=Selector" & vbLf & "SELECTORNAME=taken" & vbLf)
         End SyncLock
     End Sub
 
@@ -46,18 +46,18 @@ Public Class FamilyDTests
     End Sub
 
 
-    ''' <summary>The page's Add button and its list's actions follow the right to edit (SYSADMIN always has it, boss@FamD not).</summary>
+    ''' <summary>The page's Add button and its list's actions follow the right to edit (SYSADMIN always has it, boss@Dom not).</summary>
     <Theory>
-    <InlineData("DomainList", "LIST-DOMAINS", "SYSADMIN", "famd-a.example,famd-b.example")>
-    <InlineData("DomainList", "LIST-DOMAINS", "boss@FamD", "famd-a.example,famd-b.example")>
-    <InlineData("DirectoryList", "LIST-DIRECTORIES", "SYSADMIN", "famd-e1,famd-e2")>
-    <InlineData("DirectoryList", "LIST-DIRECTORIES", "boss@FamD", "famd-e1,famd-e2")>
+    <InlineData("DomainList", "LIST-DOMAINS", "SYSADMIN", "dom-a.example,dom-b.example")>
+    <InlineData("DomainList", "LIST-DOMAINS", "boss@Dom", "dom-a.example,dom-b.example")>
+    <InlineData("DirectoryList", "LIST-DIRECTORIES", "SYSADMIN", "dom-e1,dom-e2")>
+    <InlineData("DirectoryList", "LIST-DIRECTORIES", "boss@Dom", "dom-e1,dom-e2")>
     Public Sub ListPagesFollowTheEditRight(ByVal sPage As String, ByVal sCmd As String, ByVal sUser As String, ByVal sIds As String)
         Dim oClient As SiteClient = Client(sUser), bEdit As Boolean = sUser = "SYSADMIN"
         Dim sButton As String = Regex.Match(oClient.Get("Mondo/" & sPage & ".aspx?ME_VALIDATIONTOKEN=" & oClient.Token), "<input type=""button"" id=""[^""]*btnAdd""[^>]*>").Value
         Assert.Equal(bEdit, sButton.Contains("ShowWindow("))
         Assert.Equal(Not bEdit, sButton.Contains("disabled"))
-        Dim sXml As String = oClient.Command(sCmd, "Postoffice", "FamD")
+        Dim sXml As String = oClient.Command(sCmd, "Postoffice", "Dom")
         Assert.Equal(sIds, SiteClient.Ids(sXml))
         Assert.Contains("<ACTION TYPE=""" & If(bEdit, "EDIT", "VIEW") & """>", sXml)
         Assert.Contains(If(sCmd = "LIST-DOMAINS", "<REDIRECTION_STATUS>1</REDIRECTION_STATUS>" & vbNewLine & "<REDIRECTION_HOSTS><![CDATA[relay.example]]>", "<DISPLAY_NAME><![CDATA[Jörg]]>"), sXml)
@@ -65,13 +65,13 @@ Public Class FamilyDTests
 
     <Fact>
     Public Sub ContactPhotoIsUploadedAndAnswered()
-        Dim oClient As SiteClient = Client("boss@FamD")
-        Dim oDefault As HttpResponseMessage = oClient.GetResponse(oClient.CommandUrl("GET-CONTACT", "Options", "PHOTO", "ID", "famd-e1"))
+        Dim oClient As SiteClient = Client("boss@Dom")
+        Dim oDefault As HttpResponseMessage = oClient.GetResponse(oClient.CommandUrl("GET-CONTACT", "Options", "PHOTO", "ID", "dom-e1"))
         Assert.Equal("image/jpeg", oDefault.Content.Headers.ContentType.MediaType)
         Assert.Equal(oClient.GetResponse("Skins/Default/contacts_default_img.jpg").Content.ReadAsByteArrayAsync().Result, oDefault.Content.ReadAsByteArrayAsync().Result)
 
-        Assert.Contains("<RETURN_VALUE>0</RETURN_VALUE>", UploadPhoto(oClient, "famd-e1"))
-        Dim oPhoto As HttpResponseMessage = oClient.GetResponse(oClient.CommandUrl("GET-CONTACT", "Options", "PHOTO", "ID", "famd-e1"))
+        Assert.Contains("<RETURN_VALUE>0</RETURN_VALUE>", UploadPhoto(oClient, "dom-e1"))
+        Dim oPhoto As HttpResponseMessage = oClient.GetResponse(oClient.CommandUrl("GET-CONTACT", "Options", "PHOTO", "ID", "dom-e1"))
         Assert.Equal("image/png", oPhoto.Content.Headers.ContentType.MediaType)
         Assert.Equal(Convert.FromBase64String(PNG), oPhoto.Content.ReadAsByteArrayAsync().Result)
     End Sub
@@ -80,9 +80,9 @@ Public Class FamilyDTests
     <Theory>
     <InlineData("boss", True, "0")>
     <InlineData("nobody", True, "1")>
-    <InlineData("famd-e2", False, "1")>
+    <InlineData("dom-e2", False, "1")>
     Public Sub SetContactNeedsAnEntryAndAFile(ByVal sId As String, ByVal bFile As Boolean, ByVal sResult As String)
-        Dim oClient As SiteClient = Client("boss@FamD")
+        Dim oClient As SiteClient = Client("boss@Dom")
         Dim sAnswer As String = If(bFile, UploadPhoto(oClient, sId), oClient.Post(oClient.CommandUrl("SET-CONTACT", "Options", "PHOTO", "ID", sId)))
         Assert.Contains("<RETURN_VALUE>" & sResult & "</RETURN_VALUE>", sAnswer)
     End Sub
@@ -97,10 +97,10 @@ Public Class FamilyDTests
     <InlineData("10", True)>
     <InlineData("9", False)>
     Public Sub ContactDetailsOfferAPhotoFromVersion10(ByVal sVersion As String, ByVal bPhoto As Boolean)
-        Dim oClient As SiteClient = Client("boss@FamD")
+        Dim oClient As SiteClient = Client("boss@Dom")
         Try
             SetRegistry("Product Version", sVersion)
-            Dim sPage As String = oClient.Get("Mondo/ContactDetails.aspx?ID=famd-e1")
+            Dim sPage As String = oClient.Get("Mondo/ContactDetails.aspx?ID=dom-e1")
             Assert.Contains("ctlGeneral$txtFirstName", sPage)
             Assert.Equal(bPhoto, sPage.Contains("<input type=""file"""))
         Finally
@@ -126,9 +126,9 @@ Public Class FamilyDTests
 
     <Fact>
     Public Sub DKIMListShowsEachDomainsSigningAndSelector()
-        Dim sXml As String = Client("SYSADMIN").Command("LIST-DKIM-DOMAINS", "Postoffice", "FamD")
-        Assert.Contains("<ELEMENT ID=""famd-a.example"">" & vbNewLine & "<STATUS>1</STATUS>" & vbNewLine & "<ACTIVE_SELECTOR><![CDATA[mail]]>", sXml)
-        Assert.Contains("<ELEMENT ID=""famd-b.example"">" & vbNewLine & "<STATUS></STATUS>" & vbNewLine & "<ACTIVE_SELECTOR><![CDATA[]]>", sXml)
+        Dim sXml As String = Client("SYSADMIN").Command("LIST-DKIM-DOMAINS", "Postoffice", "Dom")
+        Assert.Contains("<ELEMENT ID=""dom-a.example"">" & vbNewLine & "<STATUS>1</STATUS>" & vbNewLine & "<ACTIVE_SELECTOR><![CDATA[mail]]>", sXml)
+        Assert.Contains("<ELEMENT ID=""dom-b.example"">" & vbNewLine & "<STATUS></STATUS>" & vbNewLine & "<ACTIVE_SELECTOR><![CDATA[]]>", sXml)
         Assert.Contains("<ACTION TYPE=""CREATE"">", sXml)
     End Sub
 
@@ -148,18 +148,18 @@ Public Class FamilyDTests
 
     <Fact>
     Public Sub DKIMNewMakesTheKeyAndTheSelectorRow()
-        Assert.Contains("<script>self.close()</script>", CreateSelector("famd-a.example", "s2048", "2048"))
+        Assert.Contains("<script>self.close()</script>", CreateSelector("dom-a.example", "s2048", "2048"))
         Dim sConfig As String = Path.Combine(oSite.DataFolder, "Config")
-        Assert.Contains("PRIVATE KEY-----", File.ReadAllText(Path.Combine(sConfig, "s2048-famd-a.example.key")))
-        Assert.Contains("SELECTORNAME=s2048" & vbLf & "TYPE=Selector", File.ReadAllText(Path.Combine(sConfig, "DKIM-famd-a.example.SYS")))
+        Assert.Contains("PRIVATE KEY-----", File.ReadAllText(Path.Combine(sConfig, "s2048-dom-a.example.key")))
+        Assert.Contains("SELECTORNAME=s2048" & vbLf & "TYPE=Selector", File.ReadAllText(Path.Combine(sConfig, "DKIM-dom-a.example.SYS")))
     End Sub
 
     <Theory>
-    <InlineData("famd-a.example", "", "1024", "Please enter a name for the selector")>
-    <InlineData("famd-a.example", "a/b", "1024", "The selector name must be a valid filename.")>
-    <InlineData("famd-a.example", "a;b", "1024", "The selector name can't contain "";"".")>
-    <InlineData("famd-a.example", "taken", "1024", "That selector already exists")>
-    <InlineData("famd-a.example", "nosize", "", "Please choose a key size")>
+    <InlineData("dom-a.example", "", "1024", "Please enter a name for the selector")>
+    <InlineData("dom-a.example", "a/b", "1024", "The selector name must be a valid filename.")>
+    <InlineData("dom-a.example", "a;b", "1024", "The selector name can't contain "";"".")>
+    <InlineData("dom-a.example", "taken", "1024", "That selector already exists")>
+    <InlineData("dom-a.example", "nosize", "", "Please choose a key size")>
     <InlineData("unknown.example", "s1", "1024", Nothing)>
     Public Sub DKIMNewRefusesBadSelectors(ByVal sDomain As String, ByVal sName As String, ByVal sSize As String, ByVal sAlert As String)
         Dim sPage As String = CreateSelector(sDomain, sName, sSize)
@@ -170,12 +170,12 @@ Public Class FamilyDTests
     ''' <summary>Filter "grp", descending, one item a page: page 3 answers its neighbours too (grp4, grp3, grp2).</summary>
     <Theory>
     <InlineData("LIST-GROUPS", "SYSADMIN", "EDIT")>
-    <InlineData("LIST-GROUPS", "boss@FamDX", Nothing)>
+    <InlineData("LIST-GROUPS", "boss@DomX", Nothing)>
     <InlineData("LIST-LISTS", "SYSADMIN", "EDIT")>
-    <InlineData("LIST-LISTS", "boss@FamD", "VIEW")>
-    <InlineData("LIST-LISTS", "boss@FamDX", Nothing)>
+    <InlineData("LIST-LISTS", "boss@Dom", "VIEW")>
+    <InlineData("LIST-LISTS", "boss@DomX", Nothing)>
     Public Sub GroupsAndListsFilterSortAndPage(ByVal sCmd As String, ByVal sUser As String, ByVal sAction As String)
-        Dim sXml As String = Client(sUser).Command(sCmd, "Postoffice", "FamD", "Filter", "grp", "SortOrder", "Desc", "IPP", "1", "Page", "3")
+        Dim sXml As String = Client(sUser).Command(sCmd, "Postoffice", "Dom", "Filter", "grp", "SortOrder", "Desc", "IPP", "1", "Page", "3")
         If sAction Is Nothing Then
             Assert.DoesNotContain("BASEELEMENT", sXml)
             Return

@@ -1,8 +1,8 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Family F: campaign statistics (Distributions, ShowChart, ShowDistribution), ad campaigns and banners.</summary>
+''' <summary>Campaign statistics (Distributions, ShowChart, ShowDistribution), ad campaigns and banners.</summary>
 <Collection("Site")>
-Public Class FamilyFTests
+Public Class CampaignTests
     Private ReadOnly oSite As SiteFixture
     Private ReadOnly oClient As SiteClient
     Private ReadOnly sCampaigns As String
@@ -56,36 +56,36 @@ Public Class FamilyFTests
         For Each sFile As String In System.IO.Directory.GetFiles(sCampaigns)
             File.Delete(sFile)
         Next
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-Spring.txt"), "a@f.test:1")
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-Autumn.txt"), "b@f.test:5")
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-Spring.txt"), "a@f.test:1")
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-Autumn.txt"), "b@f.test:5")
         Dim sUrl As String = PageUrl("Distributions.aspx")
         Dim sPage As String = oClient.Get(sUrl)
         Assert.Contains("Select a campaign to see its delivery results", sPage)
-        Assert.Contains("<option value=""FamF-Spring"">FamF-Spring</option>", sPage.Replace(" selected=""selected""", ""))
-        Assert.Contains("<option value=""FamF-Autumn"">FamF-Autumn</option>", sPage.Replace(" selected=""selected""", ""))
+        Assert.Contains("<option value=""Camp-Spring"">Camp-Spring</option>", sPage.Replace(" selected=""selected""", ""))
+        Assert.Contains("<option value=""Camp-Autumn"">Camp-Autumn</option>", sPage.Replace(" selected=""selected""", ""))
 
-        Dim oDownload As HttpResponseMessage = PostBack(sUrl, "ddlCampaigns", "FamF-Autumn", "cmdDownloadCampaign", "Download campaign")
-        Assert.Equal("attachment; filename=""FamF-Autumn.txt""", String.Join("", oDownload.Content.Headers.GetValues("Content-Disposition")))
-        Assert.Equal(File.ReadAllText(Path.Combine(sCampaigns, "FamF-Autumn.txt")), Text(oDownload))
+        Dim oDownload As HttpResponseMessage = PostBack(sUrl, "ddlCampaigns", "Camp-Autumn", "cmdDownloadCampaign", "Download campaign")
+        Assert.Equal("attachment; filename=""Camp-Autumn.txt""", String.Join("", oDownload.Content.Headers.GetValues("Content-Disposition")))
+        Assert.Equal(File.ReadAllText(Path.Combine(sCampaigns, "Camp-Autumn.txt")), Text(oDownload))
         ' No process of this machine keeps the downloaded file open.
-        Dim oHandles As Process = Process.Start(New ProcessStartInfo("bash", "-c ""find /proc/[0-9]*/fd -lname '*/FamF-Autumn.txt' 2>/dev/null | wc -l""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim oHandles As Process = Process.Start(New ProcessStartInfo("bash", "-c ""find /proc/[0-9]*/fd -lname '*/Camp-Autumn.txt' 2>/dev/null | wc -l""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Assert.Equal("0", oHandles.StandardOutput.ReadToEnd().Trim())
 
-        sPage = Text(PostBack(sUrl, "ddlCampaigns", "FamF-Autumn", "cmdClearCampaign", "Clear campaign"))
-        Assert.False(File.Exists(Path.Combine(sCampaigns, "FamF-Autumn.txt")))
-        Assert.DoesNotContain(">FamF-Autumn<", sPage)
+        sPage = Text(PostBack(sUrl, "ddlCampaigns", "Camp-Autumn", "cmdClearCampaign", "Clear campaign"))
+        Assert.False(File.Exists(Path.Combine(sCampaigns, "Camp-Autumn.txt")))
+        Assert.DoesNotContain(">Camp-Autumn<", sPage)
         Assert.Contains("id=""pnlResultsPanel""", sPage)
 
-        sPage = Text(PostBack(sUrl, "ddlCampaigns", "FamF-Spring", "cmdClearCampaign", "Clear campaign"))
-        Assert.False(File.Exists(Path.Combine(sCampaigns, "FamF-Spring.txt")))
+        sPage = Text(PostBack(sUrl, "ddlCampaigns", "Camp-Spring", "cmdClearCampaign", "Clear campaign"))
+        Assert.False(File.Exists(Path.Combine(sCampaigns, "Camp-Spring.txt")))
         Assert.DoesNotContain("id=""pnlResultsPanel""", sPage)
         Assert.Matches("name=""cmdDownloadCampaign""[^>]*disabled=""disabled""", sPage)
     End Sub
 
     <Fact>
     Public Sub ShowChartCountsTheLatestResultOfEachAddress()
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-Chart.txt"), "a@f.test:1", "b@f.test:1", "c@f.test:1", "a@f.test:5", "d@f.test:5", "e@f.test:10", "f@f.test:7")
-        Dim sPage As String = oClient.Get(PageUrl("ShowChart.aspx?Campaign=FamF-Chart"))
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-Chart.txt"), "a@f.test:1", "b@f.test:1", "c@f.test:1", "a@f.test:5", "d@f.test:5", "e@f.test:10", "f@f.test:7")
+        Dim sPage As String = oClient.Get(PageUrl("ShowChart.aspx?Campaign=Camp-Chart"))
         Dim oValues = Regex.Matches(sPage, "class=""GraphColumn""[^>]*>(?:<CENTER><DIV[^>]*>(\d+)</DIV></CENTER>|&nbsp;)</TD>").Cast(Of Match).Select(Function(o) o.Groups(1).Value)
         Dim oLabels = Regex.Matches(sPage, "class=""DataLabel""[^>]*><CENTER>([^<]*)</CENTER>").Cast(Of Match).Select(Function(o) o.Groups(1).Value)
         Assert.Equal({"2", "2", "1", ""}, oValues.ToArray())
@@ -94,8 +94,8 @@ Public Class FamilyFTests
 
     <Fact>
     Public Sub ShowChartDrawsNothingOutsideTheCampaignFolder()
-        WriteCampaign(Path.Combine(sCampaigns, "..", "FamF-Outside.txt"), "a@f.test:1")
-        Dim sPage As String = oClient.Get(PageUrl("ShowChart.aspx?Campaign=..%5CFamF-Outside"))
+        WriteCampaign(Path.Combine(sCampaigns, "..", "Camp-Outside.txt"), "a@f.test:1")
+        Dim sPage As String = oClient.Get(PageUrl("ShowChart.aspx?Campaign=..%5CCamp-Outside"))
         Assert.DoesNotContain("GraphColumn", sPage)
     End Sub
 
@@ -106,8 +106,8 @@ Public Class FamilyFTests
     <InlineData(4, "")>
     <InlineData(5, "d@f.test")>
     Public Sub ShowDistributionShowsTheLatestResultsOfTheTable(ByVal iTable As Integer, ByVal sAddresses As String)
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-Table.txt"), "a@f.test:1", "b@f.test:1", "a@f.test:5", "c@f.test:10", "d@f.test:99")
-        Dim sPage As String = oClient.Get(PageUrl("ShowDistribution.aspx?Campaign=FamF-Table&Table=" & iTable))
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-Table.txt"), "a@f.test:1", "b@f.test:1", "a@f.test:5", "c@f.test:10", "d@f.test:99")
+        Dim sPage As String = oClient.Get(PageUrl("ShowDistribution.aspx?Campaign=Camp-Table&Table=" & iTable))
         Dim oFound = Regex.Matches(sPage, "<td>([^<@]+@f\.test)</td>").Cast(Of Match).Select(Function(o) o.Groups(1).Value).OrderBy(Function(s) s)
         Assert.Equal(sAddresses, String.Join(" ", oFound))
         If sAddresses = "" Then Assert.Contains("No items to display", sPage)
@@ -115,10 +115,10 @@ Public Class FamilyFTests
 
     <Fact>
     Public Sub ShowDistributionRemovesTheSelectedMembers()
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-News.txt"), "a@f.test:1", "b@f.test:5", "c@f.test:1")
-        oSite.AddRows("Lists", asLists, {"CylaTia", "FamF-News", "", "1", "0", "", "0"})
-        oSite.AddRows("ListMembers", asMembers, {"CylaTia", "FamF-News", "a@f.test", "0", "1"}, {"CylaTia", "FamF-News", "b@f.test", "0", "1"})
-        Dim sUrl As String = PageUrl("ShowDistribution.aspx?Campaign=FamF-News&Table=0")
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-News.txt"), "a@f.test:1", "b@f.test:5", "c@f.test:1")
+        oSite.AddRows("Lists", asLists, {"CylaTia", "Camp-News", "", "1", "0", "", "0"})
+        oSite.AddRows("ListMembers", asMembers, {"CylaTia", "Camp-News", "a@f.test", "0", "1"}, {"CylaTia", "Camp-News", "b@f.test", "0", "1"})
+        Dim sUrl As String = PageUrl("ShowDistribution.aspx?Campaign=Camp-News&Table=0")
         Dim sPage As String = oClient.Get(sUrl)
         Assert.Contains("<td>a@f.test</td><td>Success</td><td>Subscribed</td>", sPage)
         Assert.Contains("<td>c@f.test</td><td>Success</td><td>Unsubscribed</td>", sPage)
@@ -134,42 +134,42 @@ Public Class FamilyFTests
 
     <Fact>
     Public Sub ShowDistributionOfAListInSubscriptionMode4ShowsNoStateAndNoRemove()
-        WriteCampaign(Path.Combine(sCampaigns, "FamF-Db.txt"), "a@f.test:1")
-        oSite.AddRows("Lists", asLists, {"CylaTia", "FamF-Db", "", "1", "0", "", "4"})
-        oSite.AddRows("ListMembers", asMembers, {"CylaTia", "FamF-Db", "a@f.test", "0", "1"})
-        Dim sPage As String = oClient.Get(PageUrl("ShowDistribution.aspx?Campaign=FamF-Db&Table=0"))
+        WriteCampaign(Path.Combine(sCampaigns, "Camp-Db.txt"), "a@f.test:1")
+        oSite.AddRows("Lists", asLists, {"CylaTia", "Camp-Db", "", "1", "0", "", "4"})
+        oSite.AddRows("ListMembers", asMembers, {"CylaTia", "Camp-Db", "a@f.test", "0", "1"})
+        Dim sPage As String = oClient.Get(PageUrl("ShowDistribution.aspx?Campaign=Camp-Db&Table=0"))
         Assert.Contains("<td>a@f.test</td><td>Success</td><td>-</td>", sPage)
         Assert.Matches("name=""cmdRemoveAll""[^>]*disabled=""disabled""", sPage)
     End Sub
 
     <Fact>
     Public Sub CampaignsAreAddedRenamedAndDeleted()
-        Ok(oClient.Command("ADD-CAMPAIGN", "Name", "FamF-Ads"))
-        Assert.Contains("<ERROR_DESCRIPTION>A campaign of this name already exists.</ERROR_DESCRIPTION>", oClient.Command("ADD-CAMPAIGN", "Name", "famf-ads"))
-        Ok(oClient.Command("EDIT-CAMPAIGN", "Name", "FamF-Ads", "NewName", "FamF-Promo"))
+        Ok(oClient.Command("ADD-CAMPAIGN", "Name", "Camp-Ads"))
+        Assert.Contains("<ERROR_DESCRIPTION>A campaign of this name already exists.</ERROR_DESCRIPTION>", oClient.Command("ADD-CAMPAIGN", "Name", "camp-ads"))
+        Ok(oClient.Command("EDIT-CAMPAIGN", "Name", "Camp-Ads", "NewName", "Camp-Promo"))
         Dim sList As String = oClient.Command("LIST-CAMPAIGNS")
-        Assert.Contains("<ELEMENT ID=""FamF-Promo"">", sList)
-        Assert.DoesNotContain("FamF-Ads", sList)
-        Ok(oClient.Command("DELETE-CAMPAIGN", "Name", "FamF-Promo"))
-        Assert.DoesNotContain("FamF-Promo", oClient.Command("LIST-CAMPAIGNS"))
-        Assert.Contains("<ERROR_DESCRIPTION>The campaign does not exist.</ERROR_DESCRIPTION>", oClient.Command("DELETE-CAMPAIGN", "Name", "FamF-Promo"))
+        Assert.Contains("<ELEMENT ID=""Camp-Promo"">", sList)
+        Assert.DoesNotContain("Camp-Ads", sList)
+        Ok(oClient.Command("DELETE-CAMPAIGN", "Name", "Camp-Promo"))
+        Assert.DoesNotContain("Camp-Promo", oClient.Command("LIST-CAMPAIGNS"))
+        Assert.Contains("<ERROR_DESCRIPTION>The campaign does not exist.</ERROR_DESCRIPTION>", oClient.Command("DELETE-CAMPAIGN", "Name", "Camp-Promo"))
     End Sub
 
     <Fact>
     Public Sub BannersKeepTheirOrderAndDetails()
-        oClient.Command("ADD-CAMPAIGN", "Name", "FamF-Banners")
+        oClient.Command("ADD-CAMPAIGN", "Name", "Camp-Banners")
         For Each sBanner As String In {"One", "Two", "Three"}
-            Ok(oClient.Command("ADD-BANNER", "Campaign", "FamF-Banners", "Name", sBanner))
+            Ok(oClient.Command("ADD-BANNER", "Campaign", "Camp-Banners", "Name", sBanner))
         Next
-        Ok(oClient.Command("PROMOTE-BANNER", "Campaign", "FamF-Banners", "Name", "Three"))
-        Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", oClient.Command("DEMOTE-BANNER", "Campaign", "FamF-Banners", "Name", "Two"))
-        Ok(oClient.Command("DEMOTE-BANNER", "Campaign", "FamF-Banners", "Name", "One"))
-        Ok(oClient.Command("EDIT-BANNER", "Campaign", "FamF-Banners", "Banner", "Two", "NewName", "Deux", "Image", "/ads/2.png", "Link", "http://f.test/", "Target", "_blank", "Duration", "30"))
-        Ok(oClient.Command("EDIT-BANNER", "Campaign", "FamF-Banners", "Banner", "Deux", "Duration", "45"))
-        Assert.Contains("<NAME>Deux</NAME>" & vbCrLf & "<IMG>/ads/2.png</IMG>" & vbCrLf & "<HREF>http://f.test/</HREF>" & vbCrLf & "<TARGET>_blank</TARGET>" & vbCrLf & "<DURATION>45</DURATION>", oClient.Command("GET-BANNER", "Campaign", "FamF-Banners", "Banner", "Deux"))
-        Ok(oClient.Command("DELETE-BANNER", "Campaign", "FamF-Banners", "Name", "Three"))
-        Dim sList As String = oClient.Command("LIST-BANNERS", "Campaign", "FamF-Banners")
+        Ok(oClient.Command("PROMOTE-BANNER", "Campaign", "Camp-Banners", "Name", "Three"))
+        Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", oClient.Command("DEMOTE-BANNER", "Campaign", "Camp-Banners", "Name", "Two"))
+        Ok(oClient.Command("DEMOTE-BANNER", "Campaign", "Camp-Banners", "Name", "One"))
+        Ok(oClient.Command("EDIT-BANNER", "Campaign", "Camp-Banners", "Banner", "Two", "NewName", "Deux", "Image", "/ads/2.png", "Link", "http://f.test/", "Target", "_blank", "Duration", "30"))
+        Ok(oClient.Command("EDIT-BANNER", "Campaign", "Camp-Banners", "Banner", "Deux", "Duration", "45"))
+        Assert.Contains("<NAME>Deux</NAME>" & vbCrLf & "<IMG>/ads/2.png</IMG>" & vbCrLf & "<HREF>http://f.test/</HREF>" & vbCrLf & "<TARGET>_blank</TARGET>" & vbCrLf & "<DURATION>45</DURATION>", oClient.Command("GET-BANNER", "Campaign", "Camp-Banners", "Banner", "Deux"))
+        Ok(oClient.Command("DELETE-BANNER", "Campaign", "Camp-Banners", "Name", "Three"))
+        Dim sList As String = oClient.Command("LIST-BANNERS", "Campaign", "Camp-Banners")
         Assert.Equal({"One", "Deux"}, Regex.Matches(sList, "<ELEMENT ID=""([^""]+)""").Cast(Of Match).Select(Function(o) o.Groups(1).Value).ToArray())
-        Assert.Contains("<ERROR_DESCRIPTION>The banner does not exist.</ERROR_DESCRIPTION>", oClient.Command("GET-BANNER", "Campaign", "FamF-Banners", "Banner", "Three"))
+        Assert.Contains("<ERROR_DESCRIPTION>The banner does not exist.</ERROR_DESCRIPTION>", oClient.Command("GET-BANNER", "Campaign", "Camp-Banners", "Banner", "Three"))
     End Sub
 End Class

@@ -1,9 +1,9 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
 
-''' <summary>Family B: login, logout, token checks, the Login, Welcome, Timeout and mobile prompt pages.</summary>
+''' <summary>Login, logout, token checks, the Login, Welcome, Timeout and mobile prompt pages.</summary>
 <Collection("Site")>
-Public Class FamilyBTests
+Public Class LoginTests
     Private ReadOnly oSite As SiteFixture
 
     Public Sub New(ByVal oSite As SiteFixture)
@@ -78,9 +78,9 @@ Public Class FamilyBTests
 
     <Fact>
     Public Sub UserMailboxIsRefusedAdministratorCommands()
-        oSite.AddLogin("CylaTia", "familyb-user", "userpw", "USER")
+        oSite.AddLogin("CylaTia", "plain-user", "userpw", "USER")
         Dim oClient As SiteClient = oSite.NewClient()
-        Assert.Contains("""AuthenticationResult"":1", oClient.Login("familyb-user@CylaTia", "userpw"))
+        Assert.Contains("""AuthenticationResult"":1", oClient.Login("plain-user@CylaTia", "userpw"))
         Dim sAnswer As String = oClient.Command("LOGOUT")
         Assert.Contains("<RETURN_VALUE>1</RETURN_VALUE>", sAnswer)
         Assert.DoesNotContain("<RETURNVALUE>1</RETURNVALUE>", sAnswer)
@@ -135,8 +135,8 @@ Public Class TwoFactorSiteFixture
     End Sub
 End Class
 
-''' <summary>Family B: two-factor keys at login, on a site of their own.</summary>
-Public Class FamilyBTwoFactorTests
+''' <summary>Two-factor keys at login, on a site of their own.</summary>
+Public Class LoginTwoFactorTests
     Implements IClassFixture(Of TwoFactorSiteFixture)
     Private ReadOnly oSite As SiteFixture
 
