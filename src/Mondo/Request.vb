@@ -1962,14 +1962,14 @@ Public Class Request
     Sub subDownloadLogFile(ByVal strFile As String, ByVal strService As String, ByVal strAction As String, Optional strPostoffice As String = "")
         'If specified access requires a particular postoffice, sysadmins are allowed to download everything
         If CylaTia.Features.HasAccessToPostoffice(Session, strPostoffice) Then
-            Dim strLogDirectory As String
+            Dim strLogFile As String
             Dim strContents As String = ""
             Dim bDownloadZip As Boolean
             'If specified postoffice - load the specified files, applying an appropriate filter
             If Not CylaTia.Utilities.IllegalParentPath(strFile, Nothing) And Not CylaTia.Utilities.IllegalParentPath(strService, Nothing) Then
 
-                strLogDirectory = CylaTia.Administration.modConfig.GetLoggingDirectory(strService, "Activity") & "\" & strFile
-                If System.IO.File.Exists(strLogDirectory) Then
+                strLogFile = CylaTia.Administration.modConfig.GetLoggingDirectory(strService, "Activity") & "\" & strFile
+                If System.IO.File.Exists(strLogFile) Then
                     Try
                         bDownloadZip = False
                         If Not String.IsNullOrEmpty(strAction) Then
@@ -1979,7 +1979,7 @@ Public Class Request
                         Response.ContentType = "application/octet-stream"
                         If Not (String.IsNullOrEmpty(strPostoffice)) Then
                             'Filter for this postoffice only
-                            strContents = LoadFilteredFile(strLogDirectory, strPostoffice, FilteredFileFormat.W3CFormat)
+                            strContents = LoadFilteredFile(strLogFile, strPostoffice, FilteredFileFormat.W3CFormat)
 
                             If Not bDownloadZip Then
 
@@ -1998,12 +1998,12 @@ Public Class Request
                         Else
 
                             If Not bDownloadZip Then
-                                Dim fileInfo = New System.IO.FileInfo(strLogDirectory)
+                                Dim fileInfo = New System.IO.FileInfo(strLogFile)
 
                                 Response.AddHeader("Content-Disposition", "attachment; filename=" & strFile)
                                 Response.AddHeader("Content-Length", fileInfo.Length.ToString)
 
-                                Using fileStream As System.IO.FileStream = System.IO.File.Open(strLogDirectory, IO.FileMode.Open, System.IO.FileAccess.Read, IO.FileShare.Write)
+                                Using fileStream As System.IO.FileStream = System.IO.File.Open(strLogFile, IO.FileMode.Open, System.IO.FileAccess.Read, IO.FileShare.Write)
                                     Dim contents(fileInfo.Length - 1) As Byte
                                     Dim resultBytes As Integer = fileStream.Read(contents, 0, fileInfo.Length)
                                     If resultBytes > 0 Then
@@ -2015,7 +2015,7 @@ Public Class Request
 
                                 Response.AddHeader("Content-Disposition", "attachment; filename=" & strFile)
 
-                                CylaTia.Utilities.WriteFileAsZip(Response, strLogDirectory)
+                                CylaTia.Utilities.WriteFileAsZip(Response, strLogFile)
                                 Response.End()
 
                             End If

@@ -217,14 +217,14 @@ Partial Public Class SMSDetails
 		If Not CylaTia.Utilities.FormValidationFailed(Request, Session.SessionID, Session("ME_VALIDATIONTOKEN")) Then
 
 			Dim mySMSAddress As New CylaTia.SMSAddress
-			Dim groupMailAddress As String
+			Dim sMailAddress As String
 
-			groupMailAddress = Me.txtAddress.Text & "@" & Me.ddlDomains.SelectedValue
+			sMailAddress = Me.txtAddress.Text & "@" & Me.ddlDomains.SelectedValue
 
 			' Delete runs no validation and removes the mapping built from the posted address,
 			' domain and number.
 			If ParseRequestArgument("DialogCmd") = "Delete" Then
-				mySMSAddress.Address = groupMailAddress
+				mySMSAddress.Address = sMailAddress
 				mySMSAddress.Number = Me.txtNumber.Text
 				mySMSAddress.RemoveSMSAddress(gSession_ACCOUNT, "")
 				CylaTia.Utilities.RefreshAndClose(Response, Request)
@@ -235,7 +235,7 @@ Partial Public Class SMSDetails
 
 						' Duplicates are checked by address only; on a match the dialog stays open
 						' showing the message.
-						If mySMSAddress.SMSAddressExists(gSession_ACCOUNT, "", groupMailAddress) Then
+						If mySMSAddress.SMSAddressExists(gSession_ACCOUNT, "", sMailAddress) Then
 
 							litMessage.Text = "<B>" & uscToken.GetText("[ME_TXT-addressalreadyexists]") & "</B><BR>"
 
