@@ -115,7 +115,6 @@ Public Class DKIMNew
 
 
         Dim lRetVal As Long
-        Dim recordKey As String = ""
 
         ' Attempt to open the options file.
         lRetVal = ValueTable.ValueTable_OpenConfigFile("\DKIM-" & sDomain & ".SYS", hValueTable)

@@ -992,8 +992,6 @@ Public Class Request
                                 End If
                             End If
 
-                            Dim bEnableRedirect As Boolean = False
-
                             Dim sWebadminLang As String = Session("lang")
 
                             Dim sUserAddressMap() As String = Me.Request.Form.GetValues("AddressMap")
@@ -2038,7 +2036,6 @@ Public Class Request
     Private Sub listSMS(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal strFilter As String)
         Dim bCanEdit As Boolean
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -2257,7 +2254,6 @@ Public Class Request
     Private Sub listMailBoxes(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal strFilter As String)
         Dim bCanEdit As Boolean
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -2491,7 +2487,6 @@ Public Class Request
     Private Sub listGroups(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal strFilter As String)
 
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -2611,7 +2606,6 @@ Public Class Request
         Dim bCanAdd As Boolean
         Dim lMaxListCount As Long
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -2765,7 +2759,6 @@ Public Class Request
     Private Sub listDirectories(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal sFilter As String)
         Dim bCanEdit As Boolean
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -2896,7 +2889,6 @@ Public Class Request
     Private Sub listDkimDomains(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal sFilter As String)
         Dim bCanEdit As Boolean
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
@@ -3092,7 +3084,6 @@ Public Class Request
     Private Sub listDomains(ByVal sPostoffice As String, ByVal sSortField As String, ByVal sSortOrder As String, ByVal sFilter As String)
         Dim bCanEdit As Boolean
         Dim MiddleItemsRange As Integer = 0
-        Dim MiddleIsTopIndex As Integer = -1
         Dim MiddleIEIndex As Integer = -1
         Dim ph_iHasPaging As Integer = 0
         Dim ph_iHasPrevPaging As Integer = 0
