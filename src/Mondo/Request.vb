@@ -132,8 +132,6 @@ Public Class Request
         Dim Cmd = Me.Request.Item("Cmd")
 
         If Cmd.ToUpper = "LOGIN" Then
-            Dim sFormat As String = Me.Request.Item("Format")
-
             Dim sUserName As String
 
             sUserName = ParseRequestArgument("UserName", CylaTia.SessionValidation.ArgumentShape.EmailAddress, "")
@@ -493,9 +491,7 @@ Public Class Request
 
                 Case "SAVE-FILTER-SCRIPT"
                     Dim sPostoffice As String = Me.Request.Item("Postoffice")
-                    Dim sMailbox As String = Me.Request.Item("Mailbox")
                     Dim sCriteriaId As String = Me.Request.Item("CriteriaId")
-                    Dim sRuleId As String = Me.Request.Item("RuleId")
 
                     Dim sError As String = ""
                     'save a scripted criteria
@@ -1605,7 +1601,6 @@ Public Class Request
                 Case "SET-CONTACT"
                     'Add Photo to address book entry
                     Dim b64Encoded As String
-                    Dim sOptions As String = Me.Request.Item("Options")
                     Dim sAccountId = Me.Request.Item("ID")
 
                     If Not String.IsNullOrEmpty(sAccountId) Then

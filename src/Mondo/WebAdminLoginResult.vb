@@ -74,7 +74,6 @@ Public Class WebAdminLoginResult
     sFailureDescription = ""
     SystemDescription = ""
 
-    bReportLoginFailure = False
     AuthenticationResult = iAuthenticationResult
 
   End Sub
